@@ -188,7 +188,7 @@ Friend Class CMultiPoint
             Extent.Bottom = abottom
         End Set
     End Property
-    Private ReadOnly Property IShape_Bottom() As Double
+    Private ReadOnly Property IShape_Bottom() As Double Implements _IShape.Bottom
         Get
             IShape_Bottom = Extent.Bottom
         End Get
@@ -198,7 +198,7 @@ Friend Class CMultiPoint
             IShape_IsNull = NullShape
         End Get
     End Property
-    Private ReadOnly Property IShape_Left_Renamed() As Double
+    Private ReadOnly Property IShape_Left_Renamed() As Double Implements _IShape.Left_Renamed
         Get
             IShape_Left_Renamed = Extent.Left_Renamed
         End Get
@@ -208,12 +208,12 @@ Friend Class CMultiPoint
             NullShape = avalue
         End Set
     End Property
-    Private ReadOnly Property IShape_Right_Renamed() As Double
+    Private ReadOnly Property IShape_Right_Renamed() As Double Implements _IShape.Right_Renamed
         Get
             IShape_Right_Renamed = Extent.Right_Renamed
         End Get
     End Property
-    Private ReadOnly Property IShape_Top() As Double
+    Private ReadOnly Property IShape_Top() As Double Implements _IShape.Top
         Get
             IShape_Top = Extent.Top
         End Get
@@ -356,7 +356,7 @@ Friend Class CPoint
         End Set
 
     End Property
-    Private ReadOnly Property IShape_Bottom() As Double
+    Private ReadOnly Property IShape_Bottom() As Double Implements _IShape.Bottom
         Get
             IShape_Bottom = Y
         End Get
@@ -366,7 +366,7 @@ Friend Class CPoint
             IShape_IsNull = NullShape
         End Get
     End Property
-    Private ReadOnly Property IShape_Left_Renamed() As Double
+    Private ReadOnly Property IShape_Left_Renamed() As Double Implements _IShape.Left_Renamed
         Get
             IShape_Left_Renamed = X
         End Get
@@ -376,12 +376,12 @@ Friend Class CPoint
             NullShape = avalue
         End Set
     End Property
-    Private ReadOnly Property IShape_Right_Renamed() As Double
+    Private ReadOnly Property IShape_Right_Renamed() As Double Implements _IShape.Right_Renamed
         Get
             IShape_Right_Renamed = X
         End Get
     End Property
-    Private ReadOnly Property IShape_Top() As Double
+    Private ReadOnly Property IShape_Top() As Double Implements _IShape.Top
         Get
             IShape_Top = Y
         End Get

@@ -106,7 +106,7 @@ Friend Class CPolygon
         End Set
     End Property
 
-    Private ReadOnly Property _IShape_Bottom() As Double
+    Private ReadOnly Property _IShape_Bottom() As Double Implements _IShape.Bottom
         Get
             _IShape_Bottom = Extent.Bottom
         End Get
@@ -118,7 +118,7 @@ Friend Class CPolygon
         End Get
     End Property
 
-    Private ReadOnly Property _IShape_Left_Renamed() As Double
+    Private ReadOnly Property _IShape_Left_Renamed() As Double Implements _IShape.Left_Renamed
         Get
             _IShape_Left_Renamed = Extent.Left_Renamed
         End Get
@@ -130,13 +130,13 @@ Friend Class CPolygon
         End Set
     End Property
 
-    Private ReadOnly Property _IShape_Right_Renamed() As Double
+    Private ReadOnly Property _IShape_Right_Renamed() As Double Implements _IShape.Right_Renamed
         Get
             _IShape_Right_Renamed = Extent.Right_Renamed
         End Get
     End Property
 
-    Private ReadOnly Property _IShape_Top() As Double
+    Private ReadOnly Property _IShape_Top() As Double Implements _IShape.Top
         Get
             _IShape_Top = Extent.Top
         End Get
@@ -252,7 +252,7 @@ Friend Class CPolyLine
         End Set
     End Property
 
-    Private ReadOnly Property _IShape_Bottom() As Double
+    Private ReadOnly Property _IShape_Bottom() As Double Implements _IShape.Bottom
         Get
             _IShape_Bottom = Extent.Bottom
         End Get
@@ -264,7 +264,7 @@ Friend Class CPolyLine
         End Get
     End Property
 
-    Private ReadOnly Property _IShape_Left_Renamed() As Double
+    Private ReadOnly Property _IShape_Left_Renamed() As Double Implements _IShape.Left_Renamed
         Get
             _IShape_Left_Renamed = Extent.Left_Renamed
         End Get
@@ -276,13 +276,13 @@ Friend Class CPolyLine
         End Set
     End Property
 
-    Private ReadOnly Property _IShape_Right_Renamed() As Double
+    Private ReadOnly Property _IShape_Right_Renamed() As Double Implements _IShape.Right_Renamed
         Get
             _IShape_Right_Renamed = Extent.Right_Renamed
         End Get
     End Property
 
-    Private ReadOnly Property _IShape_Top() As Double
+    Private ReadOnly Property _IShape_Top() As Double Implements _IShape.Top
         Get
             _IShape_Top = Extent.Top
         End Get
@@ -385,7 +385,7 @@ Friend Class CRect
         End Set
     End Property
 
-    Private ReadOnly Property _IShape_Bottom() As Double
+    Private ReadOnly Property _IShape_Bottom() As Double Implements _IShape.Bottom
         Get
             _IShape_Bottom = POINT2.Y
         End Get
@@ -397,7 +397,7 @@ Friend Class CRect
         End Get
     End Property
 
-    Private ReadOnly Property _IShape_Left_Renamed() As Double
+    Private ReadOnly Property _IShape_Left_Renamed() As Double Implements _IShape.Left_Renamed
         Get
             _IShape_Left_Renamed = POINT1.X
         End Get
@@ -409,13 +409,13 @@ Friend Class CRect
         End Set
     End Property
 
-    Private ReadOnly Property _IShape_Right_Renamed() As Double
+    Private ReadOnly Property _IShape_Right_Renamed() As Double Implements _IShape.Right_Renamed
         Get
             _IShape_Right_Renamed = POINT2.X
         End Get
     End Property
 
-    Private ReadOnly Property _IShape_Top() As Double
+    Private ReadOnly Property _IShape_Top() As Double Implements _IShape.Top
         Get
             _IShape_Top = POINT1.Y
         End Get

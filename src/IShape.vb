@@ -9,27 +9,31 @@ Friend Interface _IShape
     ReadOnly Property IsNull() As Boolean
     WriteOnly Property MakeNull() As Boolean
     Function Distance(ByRef aShape As Object) As Double
+    ReadOnly Property Top() As Double
+    ReadOnly Property Bottom() As Double
+    ReadOnly Property Left_Renamed() As Double
+    ReadOnly Property Right_Renamed() As Double
 
 End Interface
 Friend Class IShape
     Implements _IShape
 
-    ReadOnly Property Top() As Double
+    ReadOnly Property Top() As Double Implements _IShape.Top
         Get
         End Get
     End Property
 
-    ReadOnly Property Bottom() As Double
+    ReadOnly Property Bottom() As Double Implements _IShape.Bottom
         Get
         End Get
     End Property
 
-    ReadOnly Property Left_Renamed() As Double
+    ReadOnly Property Left_Renamed() As Double Implements _IShape.Left_Renamed
         Get
         End Get
     End Property
 
-    ReadOnly Property Right_Renamed() As Double
+    ReadOnly Property Right_Renamed() As Double Implements _IShape.Right_Renamed
         Get
         End Get
     End Property

@@ -55,7 +55,7 @@ Module ShapeModule
         'get path of .shp file
         FNAME.SetFileSpec = ShapefileName
 
-        aShapeFile.SetFileSpec(FNAME)
+        aShapeFile.SetFileSpec(FNAME, CShapeFile.OPENCREATE.OPENIT)
 
         ' Find out the shape type of the file
         SFileType = aShapeFile.FileType

@@ -302,6 +302,24 @@ Friend Class frmInteractive
         Command3.Font = VB6.FontChangeBold(Command3.Font, True)
 
     End Sub
+
+    ''' <summary>
+    ''' While DrawMd is 4 (after Zoom_Center), a click makes the clicked picture point the centre
+    ''' (cr, ct) and steps the zoom in once, then ends the mode.
+    ''' </summary>
+    Private Sub MDraw_MouseClick(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles MDraw.MouseClick
+        Dim x As Object
+        Dim y As Object
+        If DrawMd <> 4 Then Exit Sub
+        x = (VB6.PixelsToTwipsX(eventArgs.X) + MDraw.PicXOfs) * MDraw.PicWidth / MDraw.PicXSize
+        y = (VB6.PixelsToTwipsY(eventArgs.Y) + MDraw.PicYOfs) * MDraw.PicHeight / MDraw.PicYSize
+        zy = zy + (x - cr) / (2 * fc)
+        zx = zx + (ct - y) / (2 * fc)
+        Call md_zoomer(1)
+        Call redraw()
+        DrawMd = 0
+        Command3.Font = VB6.FontChangeBold(Command3.Font, False)
+    End Sub
 	
     Private Sub frmInteractive_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
 
