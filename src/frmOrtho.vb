@@ -147,7 +147,10 @@ Friend Class frmOrtho
     End Sub
 
     Private Sub mnuPlateIds_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuPlateIds.Click
-        frmPlatesId.ShowDialog()
+        ' A new list each time: a closed dialog keeps its items and its selection.
+        Using PlateIds As New frmPlatesId
+            PlateIds.ShowDialog()
+        End Using
         List1.Items.Add("Plate Id: " & selected_plate)
     End Sub
 
