@@ -26,6 +26,7 @@ Public Class OrthoTests
         WriteFile(folder & "plate.gen", "0, 0", "10, 0")
         WriteFile(folder & "sites.txt", "5, 5, ""Here""")
         Dim ortho As frmOrtho = LoadedOrtho(folder, "10")
+        ortho.txtLong.Text = "10"
 
         ortho.Reconstruct()
 
@@ -36,12 +37,14 @@ Public Class OrthoTests
         Dim ct As Double = (globe(1) + globe(3)) / 2
         Dim R As Double = (globe(2) - globe(0)) / 2
         ortho.MDraw.Current = count
-        ' At 10 Ma the turn is 15 degrees: (0, 0) goes to latitude -15 and (10, 0) to
-        ' (cos 10 cos 15, sin 10, -cos 10 sin 15).
+        ' At 10 Ma the turn is 15 degrees: (0, 0) goes to (cos 15, 0, -sin 15) and (10, 0) to
+        ' (cos 10 cos 15, sin 10, -cos 10 sin 15); seen from longitude 10 both turn 10 degrees west.
         Dim outline As Double() = Assert.Single(NamedBoxes(ortho.MDraw, folder & "plate.gen"))
-        AssertNear(cr, outline(0), 2)
-        AssertNear(ct + Math.Cos(10 * Degree) * Math.Sin(15 * Degree) * R, outline(1), 2)
-        AssertNear(cr + Math.Sin(10 * Degree) * R, outline(2), 2)
+        Dim c10 As Double = Math.Cos(10 * Degree)
+        Dim s10 As Double = Math.Sin(10 * Degree)
+        AssertNear(cr - Math.Cos(15 * Degree) * s10 * R, outline(0), 2)
+        AssertNear(ct + c10 * Math.Sin(15 * Degree) * R, outline(1), 2)
+        AssertNear(cr + s10 * c10 * (1 - Math.Cos(15 * Degree)) * R, outline(2), 2)
         AssertNear(ct + Math.Sin(15 * Degree) * R, outline(3), 2)
     End Sub
 
