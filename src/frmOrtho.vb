@@ -165,6 +165,7 @@ Friend Class frmOrtho
         If ShapefileName = "" Then Exit Sub
         ' Closes the files that an earlier read left open, as ESRI.read_shape_files does.
         FileClose()
+        On Error GoTo errhandler
         Call Read_ShapeFile(ShapefileName)
         If rsShapes Is Nothing Then Exit Sub
         rsShapes.MoveFirst()
@@ -176,6 +177,10 @@ Friend Class frmOrtho
             List1.Items.Add(Trim(Line))
             rsShapes.MoveNext()
         Loop
+        Exit Sub
+errhandler:
+        ' CShapeFile and CFileName report a missing or badly named file here.
+        List1.Items.Add(Err.Description)
     End Sub
 
     Private Sub mnuExit_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuExit.Click
