@@ -434,7 +434,7 @@ Friend Class CPoint
 
     ''' <summary>
     ''' Works in two passes. The first finds the smallest distance to any vertex. The second
-    ''' checks, in each part, the segments touching one chosen vertex, and keeps a perpendicular
+    ''' checks, in each part, the segments touching each vertex, and keeps a perpendicular
     ''' distance when it is smaller. With no parts the result is 0.
     ''' </summary>
     Private Function DistanceToPolyLine(ByRef aPolyLine As CPolyLine) As Double
@@ -462,8 +462,8 @@ Friend Class CPoint
 
                         distance = Sqrt((Xcoord - apoint.X) ^ 2 + (Ycoord - apoint.Y) ^ 2)
                         ' array_var(p) ends as the last vertex of part p that lowered the
-                        ' running minimum over all parts so far, or 1 when none did. It is not
-                        ' the nearest vertex within that part alone.
+                        ' running minimum over all parts so far, or 1 when none did. The second
+                        ' pass does not rest on it, since the nearest segment need not touch it.
                         array_var(partIndex) = counter
                         found = True
                     Else
@@ -485,51 +485,37 @@ Friend Class CPoint
         For I = 1 To aPolyLine.Count
             apart = aPolyLine.Item(I)
             counter = apart.Count
-            K = array_var(I)
+            For K = 1 To counter
 
-            ' An end vertex has one neighbour segment, while an inner vertex has two, and
-            ' tmppoint holds the second.
-            If K = 1 Then
-                StartPoint = apart.Item(1)
-                EndPoint = apart.Item(2)
-                hasNext = False
-            ElseIf K = counter Then
-                StartPoint = apart.Item(counter)
-                EndPoint = apart.Item(counter - 1)
-                hasNext = False
-            Else
-                StartPoint = apart.Item(array_var(I))
-                EndPoint = apart.Item(array_var(I) - 1)
-                tmppoint = apart.Item(array_var(I) + 1)
-                hasNext = True
-            End If
-
-            magx = EndPoint.X - StartPoint.X
-            magy = EndPoint.Y - StartPoint.Y
-            ' Two equal consecutive points give mag = 0 and dotproduct 0 / 0 = NaN. The test
-            ' below is then false, so that segment is skipped.
-            mag = Sqrt(magx ^ 2 + magy ^ 2)
-            ' Scalar projection of the vector from StartPoint to this point onto the segment
-            ' direction. A positive value with a projected length under mag means the foot of
-            ' the perpendicular lies inside the segment. Example: segment (0, 0) to (4, 0) and
-            ' point (1, 3) give dotproduct = 4 / 4 = 1, projection (1, 0) and hyp = 3, which
-            ' beats the vertex distance Sqrt(10).
-            dotproduct = (magx * (Xcoord - StartPoint.X) + magy * (Ycoord - StartPoint.Y)) / mag
-
-            If dotproduct > 0 Then
-                projx = dotproduct * 1 / mag * magx
-                projy = dotproduct * 1 / mag * magy
-                If Sqrt(projx ^ 2 + projy ^ 2) < mag Then
-                    hyp = Sqrt((Xcoord - StartPoint.X - projx) ^ 2 + (Ycoord - StartPoint.Y - projy) ^ 2)
-                    If hyp < distance Then distance = hyp
+                ' An end vertex has one neighbour segment, while an inner vertex has two, and
+                ' tmppoint holds the second.
+                If K = 1 Then
+                    StartPoint = apart.Item(1)
+                    EndPoint = apart.Item(2)
+                    hasNext = False
+                ElseIf K = counter Then
+                    StartPoint = apart.Item(counter)
+                    EndPoint = apart.Item(counter - 1)
+                    hasNext = False
+                Else
+                    StartPoint = apart.Item(K)
+                    EndPoint = apart.Item(K - 1)
+                    tmppoint = apart.Item(K + 1)
+                    hasNext = True
                 End If
-            End If
 
-            If hasNext Then
-                magx = tmppoint.X - StartPoint.X
-                magy = tmppoint.Y - StartPoint.Y
+                magx = EndPoint.X - StartPoint.X
+                magy = EndPoint.Y - StartPoint.Y
+                ' Two equal consecutive points give mag = 0 and dotproduct 0 / 0 = NaN. The test
+                ' below is then false, so that segment is skipped.
                 mag = Sqrt(magx ^ 2 + magy ^ 2)
+                ' Scalar projection of the vector from StartPoint to this point onto the segment
+                ' direction. A positive value with a projected length under mag means the foot of
+                ' the perpendicular lies inside the segment. Example: segment (0, 0) to (4, 0) and
+                ' point (1, 3) give dotproduct = 4 / 4 = 1, projection (1, 0) and hyp = 3, which
+                ' beats the vertex distance Sqrt(10).
                 dotproduct = (magx * (Xcoord - StartPoint.X) + magy * (Ycoord - StartPoint.Y)) / mag
+
                 If dotproduct > 0 Then
                     projx = dotproduct * 1 / mag * magx
                     projy = dotproduct * 1 / mag * magy
@@ -538,15 +524,30 @@ Friend Class CPoint
                         If hyp < distance Then distance = hyp
                     End If
                 End If
-            End If
+
+                If hasNext Then
+                    magx = tmppoint.X - StartPoint.X
+                    magy = tmppoint.Y - StartPoint.Y
+                    mag = Sqrt(magx ^ 2 + magy ^ 2)
+                    dotproduct = (magx * (Xcoord - StartPoint.X) + magy * (Ycoord - StartPoint.Y)) / mag
+                    If dotproduct > 0 Then
+                        projx = dotproduct * 1 / mag * magx
+                        projy = dotproduct * 1 / mag * magy
+                        If Sqrt(projx ^ 2 + projy ^ 2) < mag Then
+                            hyp = Sqrt((Xcoord - StartPoint.X - projx) ^ 2 + (Ycoord - StartPoint.Y - projy) ^ 2)
+                            If hyp < distance Then distance = hyp
+                        End If
+                    End If
+                End If
+            Next K
         Next I
         DistanceToPolyLine = distance
 
     End Function
 
     ''' <summary>
-    ''' Uses the same two passes as DistanceToPolyLine, but every chosen vertex has two
-    ''' neighbour segments. The result is the distance to the nearest boundary; no inside test
+    ''' Uses the same two passes as DistanceToPolyLine, but every vertex has two neighbour
+    ''' segments. The result is the distance to the nearest boundary; no inside test
     ''' is made, so a point inside still gets a positive distance.
     ''' </summary>
     Private Function DistanceToPolygon(ByRef aPolygon As CPolygon) As Double
@@ -591,52 +592,53 @@ Friend Class CPoint
         For I = 1 To aPolygon.Count
             apart = aPolygon.Item(I)
             counter = apart.Count
-            K = array_var(I)
+            For K = 1 To counter
 
-            ' These neighbours treat the part as a closed ring whose last point repeats the
-            ' first. Vertex 1 pairs with vertex 2 and vertex counter - 1, and the last vertex
-            ' pairs with counter - 1 and 2.
-            If K = 1 Then
-                StartPoint = apart.Item(1)
-                EndPoint = apart.Item(2)
-                tmppoint = apart.Item(counter - 1)
-            ElseIf K = counter Then
-                StartPoint = apart.Item(counter)
-                EndPoint = apart.Item(counter - 1)
-                tmppoint = apart.Item(2)
-            Else
-                StartPoint = apart.Item(array_var(I))
-                EndPoint = apart.Item(array_var(I) - 1)
-                tmppoint = apart.Item(array_var(I) + 1)
-            End If
-
-            magx = EndPoint.X - StartPoint.X
-            magy = EndPoint.Y - StartPoint.Y
-            mag = Sqrt(magx ^ 2 + magy ^ 2)
-            dotproduct = (magx * (Xcoord - StartPoint.X) + magy * (Ycoord - StartPoint.Y)) / mag
-
-            If dotproduct > 0 Then
-                projx = dotproduct * 1 / mag * magx
-                projy = dotproduct * 1 / mag * magy
-                If Sqrt(projx ^ 2 + projy ^ 2) < mag Then
-                    hyp = Sqrt((Xcoord - StartPoint.X - projx) ^ 2 + (Ycoord - StartPoint.Y - projy) ^ 2)
-                    If hyp < distance Then distance = hyp
+                ' These neighbours treat the part as a closed ring whose last point repeats the
+                ' first. Vertex 1 pairs with vertex 2 and vertex counter - 1, and the last vertex
+                ' pairs with counter - 1 and 2.
+                If K = 1 Then
+                    StartPoint = apart.Item(1)
+                    EndPoint = apart.Item(2)
+                    tmppoint = apart.Item(counter - 1)
+                ElseIf K = counter Then
+                    StartPoint = apart.Item(counter)
+                    EndPoint = apart.Item(counter - 1)
+                    tmppoint = apart.Item(2)
+                Else
+                    StartPoint = apart.Item(K)
+                    EndPoint = apart.Item(K - 1)
+                    tmppoint = apart.Item(K + 1)
                 End If
-            End If
 
-            magx = tmppoint.X - StartPoint.X
-            magy = tmppoint.Y - StartPoint.Y
-            mag = Sqrt(magx ^ 2 + magy ^ 2)
-            dotproduct = (magx * (Xcoord - StartPoint.X) + magy * (Ycoord - StartPoint.Y)) / mag
+                magx = EndPoint.X - StartPoint.X
+                magy = EndPoint.Y - StartPoint.Y
+                mag = Sqrt(magx ^ 2 + magy ^ 2)
+                dotproduct = (magx * (Xcoord - StartPoint.X) + magy * (Ycoord - StartPoint.Y)) / mag
 
-            If dotproduct > 0 Then
-                projx = dotproduct * 1 / mag * magx
-                projy = dotproduct * 1 / mag * magy
-                If Sqrt(projx ^ 2 + projy ^ 2) < mag Then
-                    hyp = Sqrt((Xcoord - StartPoint.X - projx) ^ 2 + (Ycoord - StartPoint.Y - projy) ^ 2)
-                    If hyp < distance Then distance = hyp
+                If dotproduct > 0 Then
+                    projx = dotproduct * 1 / mag * magx
+                    projy = dotproduct * 1 / mag * magy
+                    If Sqrt(projx ^ 2 + projy ^ 2) < mag Then
+                        hyp = Sqrt((Xcoord - StartPoint.X - projx) ^ 2 + (Ycoord - StartPoint.Y - projy) ^ 2)
+                        If hyp < distance Then distance = hyp
+                    End If
                 End If
-            End If
+
+                magx = tmppoint.X - StartPoint.X
+                magy = tmppoint.Y - StartPoint.Y
+                mag = Sqrt(magx ^ 2 + magy ^ 2)
+                dotproduct = (magx * (Xcoord - StartPoint.X) + magy * (Ycoord - StartPoint.Y)) / mag
+
+                If dotproduct > 0 Then
+                    projx = dotproduct * 1 / mag * magx
+                    projy = dotproduct * 1 / mag * magy
+                    If Sqrt(projx ^ 2 + projy ^ 2) < mag Then
+                        hyp = Sqrt((Xcoord - StartPoint.X - projx) ^ 2 + (Ycoord - StartPoint.Y - projy) ^ 2)
+                        If hyp < distance Then distance = hyp
+                    End If
+                End If
+            Next K
         Next I
         DistanceToPolygon = distance
     End Function

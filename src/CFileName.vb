@@ -87,9 +87,9 @@ Friend Class CFileName
                     DotPos = i
                 End If
             Next i
-            ' Both loops keep the last occurrence. This check only demands that a backslash
-            ' and a dot appear somewhere in the spec.
-            If LastSlash = -1 Or DotPos = -1 Then
+            ' Both loops keep the last occurrence. This check demands a backslash and a dot
+            ' after it, so the file name itself has an extension.
+            If LastSlash = -1 Or DotPos = -1 Or DotPos < LastSlash Then
                 Err.Raise(C_FileName_ERRORS.invalidFileSpec, "C_FileName::SetFileSpec", "The FileSpec is invalid")
             End If
 

@@ -166,7 +166,7 @@ Friend Class CShapeFile
         typePolygonZ = 15
         typeMultiPointZ = 18
 
-        typePointM = 23
+        typePointM = 21
         typePolyLineM = 23
         typePolygonM = 25
         typeMultiPointM = 28
@@ -295,7 +295,7 @@ Friend Class CShapeFile
             ' check filecode in case of error
 
             If ShxMainFileHeader.FileCode <> shpFileCode Then
-                FileClose(ShxFileHandle)
+                FileClose(ShxFileHandle, ShpFileHandle)
                 Err.Raise(vbObjectError + 519, "C_ShapeFile::SetFileSpec", "The shx file has an invalid shape code in the main header.")
             End If
 
@@ -321,7 +321,7 @@ Friend Class CShapeFile
 
             'check filecode
             If ShpMainFileHeader.FileCode <> shpFileCode Then
-                FileClose(ShpFileHandle)
+                FileClose(ShpFileHandle, ShxFileHandle)
                 Err.Raise(vbObjectError + 519, "C_ShapeFile::SetFileSpec", "The shp file has an invalid shape code in the main header.")
             End If
 
@@ -338,7 +338,7 @@ Friend Class CShapeFile
         Else ' create a new shape file
 
             ' check for ShapeType argument
-            If IsNothing(aShapeType) Then
+            If aShapeType = SHAPEFILETYPE.typeNullShape Then
                 Err.Raise(vbObjectError + 525, "C_ShapeFile::SetFileSpec", "The ShapeType argument is not optional when argument status is CREATEIT")
             Else
                 shapeType = aShapeType
@@ -439,7 +439,7 @@ Friend Class CShapeFile
                 FileGet(ShpFileHandle, recShapeType)
 
                 ' check shape type agaist class's
-                If recShapeType <> shapeType Or recShapeType = SHAPEFILETYPE.typeNullShape Then
+                If recShapeType <> shapeType And recShapeType <> SHAPEFILETYPE.typeNullShape Then
                     Err.Raise(vbObjectError + 526, "CShapeFile::ReadPoint", "A shape type does not match main header type.")
 
                 ElseIf recShapeType = SHAPEFILETYPE.typeNullShape Then
@@ -447,6 +447,7 @@ Friend Class CShapeFile
                     nVal = New CPoint
                     nVal.SetNull = True
                     rValue = nVal
+                    Return rValue
 
                 End If
 
@@ -465,6 +466,8 @@ Friend Class CShapeFile
                 Err.Raise(vbObjectError + 517, "CShapeFile::ReadPoint", "Index Record does not match main file Record")
 
             End If
+        Else
+            Err.Raise(vbObjectError + 518, "CShapeFile::ReadPoint", "The offset read from index file is larger then the mainfile size")
         End If
 
         ReadPoint = rValue
@@ -505,7 +508,7 @@ Friend Class CShapeFile
                 FileGet(ShpFileHandle, recShapeType)
 
                 ' check shape type agaist class's
-                If recShapeType <> shapeType Or recShapeType = SHAPEFILETYPE.typeNullShape Then
+                If recShapeType <> shapeType And recShapeType <> SHAPEFILETYPE.typeNullShape Then
                     Err.Raise(vbObjectError + 526, "CShapeFile::ReadPolygon", "A shape type does not match main header type.")
 
                 ElseIf recShapeType = SHAPEFILETYPE.typeNullShape Then
@@ -513,6 +516,7 @@ Friend Class CShapeFile
                     nVal = New CPolyLine
                     nVal.SetNull = True
                     rValue = nVal
+                    Return rValue
 
                 End If
 
@@ -622,7 +626,7 @@ Friend Class CShapeFile
                 FileGet(ShpFileHandle, recShapeType)
 
                 ' check shape type agaist class's
-                If recShapeType <> shapeType Or recShapeType = SHAPEFILETYPE.typeNullShape Then
+                If recShapeType <> shapeType And recShapeType <> SHAPEFILETYPE.typeNullShape Then
                     Err.Raise(vbObjectError + 526, "CShapeFile::ReadPolygon", "A shape type does not match main header type.")
 
                 ElseIf recShapeType = SHAPEFILETYPE.typeNullShape Then
@@ -630,6 +634,7 @@ Friend Class CShapeFile
                     nVal = New CPolygon
                     nVal.SetNull = True
                     rValue = nVal
+                    Return rValue
 
                 End If
 
@@ -747,7 +752,7 @@ Friend Class CShapeFile
 
 
                 ' check shape type agaist class's
-                If recShapeType <> shapeType Or recShapeType = SHAPEFILETYPE.typeNullShape Then
+                If recShapeType <> shapeType And recShapeType <> SHAPEFILETYPE.typeNullShape Then
                     Err.Raise(vbObjectError + 526, "C_ShapeFile::ReadPolys", "A shape type does not match main header type.")
 
                 ElseIf recShapeType = SHAPEFILETYPE.typeNullShape Then
@@ -755,6 +760,7 @@ Friend Class CShapeFile
                     nVal = New CMultiPoint
                     nVal.SetNull = True
                     rValue = nVal
+                    Return rValue
 
                 End If
 
@@ -897,12 +903,14 @@ Friend Class CShapeFile
 
     ''' <summary>
     ''' Writes the same 100-byte header to both files at their current position, which is the
-    ''' start on create. FileCode is swapped first so it lands big-endian. Version and shapeType
-    ''' are written little-endian.
+    ''' start on create. FileCode and FileLength (50 words, the header alone) are swapped first
+    ''' so they land big-endian, and the .shx length is then kept unswapped in memory for
+    ''' FindOffset. Version and shapeType are written little-endian.
     ''' </summary>
     Private Sub PutMainHeaders()
 
         ShxMainFileHeader.FileCode = Swap_32(shpFileCode)
+        ShxMainFileHeader.FileLength = Swap_32(FILESIZES.MainHeaderSize / 2)
         ShxMainFileHeader.version = 1000
         ShxMainFileHeader.shapeType = shapeType
         ShxMainFileHeader.u1 = 0
@@ -920,6 +928,7 @@ Friend Class CShapeFile
         ShxMainFileHeader.BndBoxZmin = 0
 
         ShpMainFileHeader.FileCode = Swap_32(shpFileCode)
+        ShpMainFileHeader.FileLength = Swap_32(FILESIZES.MainHeaderSize / 2)
         ShpMainFileHeader.version = 1000
         ShpMainFileHeader.shapeType = shapeType
         ShpMainFileHeader.u1 = 0
@@ -938,12 +947,14 @@ Friend Class CShapeFile
 
         FilePut(ShpFileHandle, ShpMainFileHeader)
         FilePut(ShxFileHandle, ShxMainFileHeader)
+        ShxMainFileHeader.FileLength = FILESIZES.MainHeaderSize / 2
     End Sub
 
     ''' <summary>
     ''' Appends a null record: an index entry pointing at the current end of the .shp, then a
-    ''' record whose 2-word content is only shape type 0. The index entry goes first because its
-    ''' offset is taken from the .shp length before the record is appended.
+    ''' record whose 2-word content is only shape type 0, then both FileLength fields. The index
+    ''' entry goes first because its offset is taken from the .shp length before the record is
+    ''' appended.
     ''' </summary>
     Private Sub PutNull()
         ' The explicit LOF + 1 position appends, and the writes that follow continue from
@@ -954,6 +965,10 @@ Friend Class CShapeFile
         FilePut(ShpFileHandle, Swap_32(RecordCount + 1), LOF(ShpFileHandle) + 1)
         FilePut(ShpFileHandle, Swap_32(2))
         FilePut(ShpFileHandle, 0)
+
+        FilePut(ShpFileHandle, Swap_32(LOF(ShpFileHandle) / 2), HEADEROFFSETS.FileLength)
+        ShxMainFileHeader.FileLength = LOF(ShxFileHandle) / 2
+        FilePut(ShxFileHandle, Swap_32(ShxMainFileHeader.FileLength), HEADEROFFSETS.FileLength)
 
         RecordCount += 1
     End Sub
@@ -985,7 +1000,8 @@ Friend Class CShapeFile
         FilePut(ShpFileHandle, Swap_32(LOF(ShpFileHandle) / 2), HEADEROFFSETS.FileLength)
         ' FileLength in both headers is set in 16-bit words at byte 25. These positioned
         ' writes move the file pointer, so each record's first write must again give LOF + 1.
-        FilePut(ShxFileHandle, Swap_32(LOF(ShxFileHandle) / 2), HEADEROFFSETS.FileLength)
+        ShxMainFileHeader.FileLength = LOF(ShxFileHandle) / 2
+        FilePut(ShxFileHandle, Swap_32(ShxMainFileHeader.FileLength), HEADEROFFSETS.FileLength)
 
         ' Counted before PutExtent, which takes RecordCount = 1 to mean the first record.
         RecordCount += 1
@@ -1077,7 +1093,8 @@ Friend Class CShapeFile
         Next aPart
 
         FilePut(ShpFileHandle, Swap_32(LOF(ShpFileHandle) / 2), HEADEROFFSETS.FileLength)
-        FilePut(ShxFileHandle, Swap_32(LOF(ShxFileHandle) / 2), HEADEROFFSETS.FileLength)
+        ShxMainFileHeader.FileLength = LOF(ShxFileHandle) / 2
+        FilePut(ShxFileHandle, Swap_32(ShxMainFileHeader.FileLength), HEADEROFFSETS.FileLength)
 
         RecordCount += 1
 
@@ -1165,7 +1182,8 @@ Friend Class CShapeFile
         Next aPart
 
         FilePut(ShpFileHandle, Swap_32(LOF(ShpFileHandle) / 2), HEADEROFFSETS.FileLength)
-        FilePut(ShxFileHandle, Swap_32(LOF(ShxFileHandle) / 2), HEADEROFFSETS.FileLength)
+        ShxMainFileHeader.FileLength = LOF(ShxFileHandle) / 2
+        FilePut(ShxFileHandle, Swap_32(ShxMainFileHeader.FileLength), HEADEROFFSETS.FileLength)
 
         RecordCount += 1
 
@@ -1211,7 +1229,8 @@ Friend Class CShapeFile
         Next aPoint
 
         FilePut(ShpFileHandle, Swap_32(LOF(ShpFileHandle) / 2), HEADEROFFSETS.FileLength)
-        FilePut(ShxFileHandle, Swap_32(LOF(ShxFileHandle) / 2), HEADEROFFSETS.FileLength)
+        ShxMainFileHeader.FileLength = LOF(ShxFileHandle) / 2
+        FilePut(ShxFileHandle, Swap_32(ShxMainFileHeader.FileLength), HEADEROFFSETS.FileLength)
 
         RecordCount += 1
 

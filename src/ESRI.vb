@@ -75,6 +75,8 @@ Module ESRI
         ' the filetype can not be set only read using enumeration cshapefile.shapefiletype.typeType
         ' this is type typpedef found within the ccshape.dll see pragma section header files (mshape.tlb)
 
+        ' Point and multipoint files write no entries, so they end with lencon -1.
+        lencon = 0
         Select Case Shp.FileType
 
             Case CShapeFile.SHAPEFILETYPE.typePoint

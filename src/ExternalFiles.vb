@@ -2,7 +2,8 @@ Module ExternalFiles
     Sub Readfile()
 
 
-        ' An empty filename reads nothing, so lencon and the arrays keep the previous read.
+        ' An empty, missing or unknown file reads nothing, and lencon -1 stores no points for it.
+        lencon = -1
         If filename = "" Then
 
         ElseIf LCase(Right(filename, 4)) = ".shp" Then
@@ -19,7 +20,7 @@ Module ExternalFiles
 
             End If
 
-        ElseIf Right(filename, 4) = ".gen" Then
+        ElseIf LCase(Right(filename, 4)) = ".gen" Then
             Dim lef As String
             Dim fl As String
 
@@ -50,7 +51,7 @@ Module ExternalFiles
         End If
 
         ' .pla is tested outside the ElseIf chain.
-        If Right(filename, 4) = ".pla" Then
+        If LCase(Right(filename, 4)) = ".pla" Then
 
             Dim lef As String
             Dim fl As String
@@ -166,9 +167,10 @@ Module ExternalFiles
         Exit Sub
 errhandler:
         FileClose(45)
-        ' par rows before parlen stay filled, and s shows the unparsed remainder.
+        ' s shows the unparsed remainder, and parlen then ends at the last good row.
         frmOrtho.List1.Items.Add("Rotation File Corrupt")
         frmOrtho.List1.Items.Add("At:" & parlen & "  " & s)
+        parlen = parlen - 1
         On Error GoTo 0
     End Sub
 

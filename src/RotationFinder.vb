@@ -134,7 +134,8 @@ store:          rot(setmirr, 1) = ramt : rot(setmirr, 2) = rphi
         Dim q1w, q1x, q1y, q1z, q2w, q2x, q2y, q2z
         Dim qw, qz, w As Single
         Dim qx, qy
-        If a1 + P1 + t1 = a2 + p2 - t2 Then
+        ' The same pole with opposite angles cancels out.
+        If a1 = a2 And P1 = p2 And t1 = -t2 Then
             amt = 90 : phit = 0 : thett = 0
             GoTo fin
         End If

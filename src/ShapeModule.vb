@@ -117,6 +117,8 @@ SkipDBF:
 
         ' NOW APPEND COLUMNS FROM DBF AND ALSO APPEND THE SHPL, SHPP and POINTS FIELDS
         ' to rsShapes
+        ' GoTo -1 ends the handling of a DBF failure, so that later errors reach ErrHandler.
+        On Error GoTo -1
         On Error GoTo ErrHandler
 
 
@@ -237,6 +239,7 @@ SkipDBF:
 
 
                             Next
+                            On Error GoTo ErrHandler
                             ' coord info
                             aLatArray(0) = aPoint.Y
                             aLongArray(0) = aPoint.X
@@ -286,9 +289,10 @@ SkipDBF:
 
 
                             Next
+                            On Error GoTo ErrHandler
                             ' count number of points
-                            ReDim aLatArray(0 To 50000)
-                            ReDim aLongArray(0 To 50000)
+                            ReDim aLatArray(0 To aMultiPoint.Count - 1)
+                            ReDim aLongArray(0 To aMultiPoint.Count - 1)
 
                             PointCount = 0
 
@@ -349,9 +353,10 @@ SkipDBF:
 
 
                                 Next
+                                On Error GoTo ErrHandler
                                 ' count number of points
-                                ReDim aLatArray(0 To 50000)
-                                ReDim aLongArray(0 To 50000)
+                                ReDim aLatArray(0 To aPart.Count - 1)
+                                ReDim aLongArray(0 To aPart.Count - 1)
 
                                 PointCount = 0
 
@@ -418,8 +423,8 @@ SkipDBF:
 
                                 ' count number of points
 
-                                ReDim aLatArray(0 To 50000)
-                                ReDim aLongArray(0 To 50000)
+                                ReDim aLatArray(0 To aPart.Count - 1)
+                                ReDim aLongArray(0 To aPart.Count - 1)
 
                                 PointCount = 0
 
@@ -487,8 +492,8 @@ SkipDBF:
 
         Exit Sub
 
-' Everything opened during the load is closed, and rsShapes is set to Nothing, so no partly filled
-' recordset is kept.
+' Everything opened during the load is closed, the temporary DBF copy is removed, and rsShapes is set
+' to Nothing, so no partly filled recordset is kept.
 ErrHandler:
         If Not rsShapes Is Nothing Then
             If rsShapes.State = ADODB.ObjectStateEnum.adStateOpen Then
@@ -509,6 +514,9 @@ ErrHandler:
         End If
         cn = Nothing
 
+        If Dir(DBFPath & "Jx23fxeZ.DBF") <> "" Then
+            Kill((DBFPath & "Jx23fxeZ.DBF"))
+        End If
 
         If Err.Number <> 0 Then
 

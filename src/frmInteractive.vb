@@ -362,6 +362,8 @@ Friend Class frmInteractive
         RecFromTable = 1
         Call md_zoomer(0)
 
+        ' Checking the option above already drew once, before the scale and centre were set.
+        MDraw.Clear()
         Call draw_net()
         Call galls()
         Call draw_bugs()
@@ -404,8 +406,8 @@ Friend Class frmInteractive
 
         futureMult = 1
         ' A negative PlateTime is treated as a future time. The 5 rotations are used, scaled by
-        ' -|Future|/5, so -10 gives futureMult -2. PlateTime is left at 5, and the negative value
-        ' survives only in Future.
+        ' -|Future|/5, so -10 gives futureMult -2. PlateTime is 5 while the plates are drawn and
+        ' gets the negative value back from Future at the end, for the next redraw.
         If PlateTime < 0 Then
             Future = PlateTime
             PlateTime = 5
@@ -592,6 +594,7 @@ dontdraw2:
         ' Leaving RecFromTable at 1 makes later redraws skip rotfnd and reuse the rotations
         ' already in rot.
         RecFromTable = 1
+        If futureMult <> 1 Then PlateTime = Future
         System.Windows.Forms.Cursor.Current = Cursors.Arrow
     End Sub
 	

@@ -7,12 +7,16 @@ Friend Class frmPlatesId
 		Dim j As Object
 		' The first line is skipped as a header, and each later line becomes one list entry.
 		FileOpen(45, PlateValues, OpenMode.Input)
-        j = LineInput(45)
-        Do While Not EOF(45)
+        ' An empty file fails at the header, and the file is still closed.
+        Try
             j = LineInput(45)
-            List1.Items.Add(j)
-        Loop 
-		FileClose(45)
+            Do While Not EOF(45)
+                j = LineInput(45)
+                List1.Items.Add(j)
+            Loop
+        Finally
+            FileClose(45)
+        End Try
 	End Sub
 	Private Sub List1_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles List1.SelectedIndexChanged
         ' Only the first three characters are kept as the plate code.

@@ -188,10 +188,12 @@ Module RotateRoutines
 		CARTESIAN(1,d1,i1,x1,y1,z1)
 		CARTESIAN(1,d2,i2,x2,y2,z2)
 		sca = ((x1 * x2) + (y1 * y2) + (z1 * z2))
-		' A dot product of exactly 1 or -1 would make the square root zero, so 0 is returned;
-		' antipodal points therefore also give 0.
-		If Math.Abs(sca) = 1 Then
+		' A dot product of exactly 1 or -1 would make the square root zero, so 0 is returned for
+		' 1 and 180 degrees for -1, the antipodal points.
+		If sca = 1 Then
 			arcangle = 0
+		ElseIf sca = -1 Then
+			arcangle = pi / deg
 		Else
 			' atan(s / sqrt(1 - s*s)) is asin(s), and pi/2 minus that is acos(s).
 			arcangle = -Math.Atan(sca / Math.Sqrt(-sca * sca + 1)) + (pi / 2)
