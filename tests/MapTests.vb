@@ -2,10 +2,10 @@ Public Class MapTests
     Private Const Degree As Double = Math.PI / 180
 
     ''' <summary>
-    ''' Reconstructs plate 101 (unturned at 0 Ma) with two sites, then opens the map as the Map
-    ''' menu does.
+    ''' Reconstructs plate 101 (unturned at 0 Ma, 7.5 degrees about latitude 0, longitude 90 at 5
+    ''' Ma) with two sites at time, then opens the map as the Map menu does.
     ''' </summary>
-    Private Function OpenedMap(ByVal folder As String) As frmInteractive
+    Private Function OpenedMap(ByVal folder As String, Optional ByVal time As String = "0") As frmInteractive
         WriteFile(folder & "rot.txt", "106 50 -20 -90 0 5", "106 70 -20 -90 90 5")
         WriteFile(folder & "plates.txt", "101, 100, 0, " & folder & "plate.gen")
         WriteFile(folder & "plate.gen", "30, 20", "40, 25")
@@ -15,7 +15,7 @@ Public Class MapTests
         bugfile = folder & "sites.txt"
         cnet = ""
         Dim ortho As frmOrtho = Global.RotateOrtho.My.MyProject.Forms.frmOrtho
-        ortho.txtTime.Text = "0"
+        ortho.txtTime.Text = time
         ortho.LoadData()
         ortho.Reconstruct()
         ortho.mnuMap.PerformClick()
@@ -34,7 +34,7 @@ Public Class MapTests
         Dim count As Integer = map.MDraw.Current
         Dim a() As Double = place(30, 20)
         Dim b() As Double = place(40, 25)
-        Dim outline() As Double = NamedBoxes(map.MDraw, folder & "plate.gen").Last()
+        Dim outline() As Double = Assert.Single(NamedBoxes(map.MDraw, folder & "plate.gen"))
         AssertNear(Math.Min(a(0), b(0)), outline(0), 1.5)
         AssertNear(Math.Min(a(1), b(1)), outline(1), 1.5)
         AssertNear(Math.Max(a(0), b(0)), outline(2), 1.5)
@@ -92,6 +92,38 @@ Public Class MapTests
             ' The click ended the mode: another click changes nothing.
             click.Invoke(draw, {New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)})
             Assert.Equal(1.2 * 1.5 * draw.OrigWidth, draw.PicXSize, 6)
+        Finally
+            map.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AFutureTimeStaysInTheFutureWhenTheProjectionChanges()
+        Dim folder As String = NewFolder("future")
+        Dim map As frmInteractive = OpenedMap(folder, "-10")
+        Dim circ As Double = map.MDraw.OrigHeight / 6
+        Dim BB As Double = 2 * Math.PI * circ * Math.Cos(45 * Degree) / 360
+        ' -10 Ma is twice the 5 Ma rotation backwards: -15 degrees about latitude 0, longitude 90.
+        Dim c As Double = Math.Cos(-15 * Degree)
+        Dim sn As Double = Math.Sin(-15 * Degree)
+        Dim place As Projection = Function(lon, lat)
+                                      Dim x As Double = Math.Cos(lat * Degree) * Math.Cos(lon * Degree)
+                                      Dim y As Double = Math.Cos(lat * Degree) * Math.Sin(lon * Degree)
+                                      Dim z As Double = Math.Sin(lat * Degree)
+                                      Dim lat2 As Double = Math.Asin(z * c - x * sn)
+                                      Return {map.MDraw.OrigWidth / 2 + BB * Math.Atan2(y, x * c + z * sn) / Degree,
+                                              map.MDraw.OrigHeight / 2 - circ * Math.Sin(lat2) * (1 + Math.Cos(45 * Degree)) / (1 + Math.Cos(lat2))}
+                                  End Function
+        Try
+            map.Option2.Checked = True
+
+            Dim a() As Double = place(30, 20)
+            Dim b() As Double = place(40, 25)
+            Dim outline() As Double = Assert.Single(NamedBoxes(map.MDraw, folder & "plate.gen"))
+            AssertNear(Math.Min(a(0), b(0)), outline(0), 1.5)
+            AssertNear(Math.Min(a(1), b(1)), outline(1), 1.5)
+            AssertNear(Math.Max(a(0), b(0)), outline(2), 1.5)
+            AssertNear(Math.Max(a(1), b(1)), outline(3), 1.5)
         Finally
             map.Close()
         End Try

@@ -87,9 +87,29 @@ Public Class OrthoTests
         Assert.Equal(New Single() {1000, 10, 11, 1000, 12}, longitude.Take(5))
         Assert.Equal(New Single() {1000, 20, 21, 1000, 22}, latitude.Take(5))
 
+        ' A missing file stores no points, not the previous file's.
         filename = folder & "none.pla"
         Readfile()
         Assert.Contains("Missing:" & folder & "none.pla", Global.RotateOrtho.My.MyProject.Forms.frmOrtho.List1.Items.Cast(Of String)())
+        Assert.Equal(-1, lencon)
+
+        WriteFile(folder & "c.GEN", "5, 6")
+        filename = folder & "c.GEN"
+        Readfile()
+        Assert.Equal(0, lencon)
+        Assert.Equal(5.0F, longitude(0))
+
+        ' A point shapefile gives no outline points.
+        Dim spec As New CFileName
+        spec.SetFileSpec = folder & "sites.shp"
+        Dim writer As New CShapeFile
+        writer.SetFileSpec(spec, CShapeFile.OPENCREATE.CREATEIT, CShapeFile.SHAPEFILETYPE.typePoint)
+        Dim site As Object = New CPoint With {.X = 1, .Y = 2}
+        writer.Add(site)
+        Closed(writer)
+        filename = folder & "sites.shp"
+        Readfile()
+        Assert.Equal(-1, lencon)
     End Sub
 
     <Fact>
@@ -111,6 +131,19 @@ Public Class OrthoTests
         Dim messages = Global.RotateOrtho.My.MyProject.Forms.frmOrtho.List1.Items.Cast(Of String)()
         Assert.Contains("Rotation File Corrupt", messages)
         Assert.Contains("At:2  bad", messages)
+        Assert.Equal(1, parlen)
+    End Sub
+
+    <Fact>
+    Public Sub AdderComposesRotationsWhoseFieldsOnlyShareASum()
+        ' Poles (10, 20) and (30, 10), 5 degrees each: 10 + 20 + 5 = 30 + 10 - 5, yet the turns
+        ' do not cancel. Quaternions give the combined angle from the angle between the poles.
+        Dim amt, phit, thett As Object
+        adder(10, 20, 5, 30, 10, 5, amt, phit, thett)
+
+        Dim poles As Double = Math.Sin(10 * Degree) * Math.Sin(30 * Degree) + Math.Cos(10 * Degree) * Math.Cos(30 * Degree) * Math.Cos(10 * Degree)
+        Dim w As Double = Math.Cos(2.5 * Degree) ^ 2 - Math.Sin(2.5 * Degree) ^ 2 * poles
+        AssertNear(2 * Math.Acos(w) / Degree, Math.Abs(thett), 0.01)
     End Sub
 
     <Fact>

@@ -15,14 +15,6 @@ Public Class ShapeFileTests
         Return spec
     End Function
 
-    ''' <summary>
-    ''' Closes a shapefile object's files through its own terminate routine, which nothing in
-    ''' the program calls.
-    ''' </summary>
-    Private Sub Closed(ByVal shapefile As CShapeFile)
-        GetType(CShapeFile).GetMethod("Class_Terminate_Renamed", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(shapefile, Nothing)
-    End Sub
-
     <Fact>
     Public Sub PolylinesWrittenThroughCShapeFileReadBackWithTheirExtent()
         Dim reader As New CShapeFile
@@ -41,6 +33,59 @@ Public Class ShapeFileTests
         Assert.Equal(-8.0, reader.Bottom)
         Assert.Equal(31.0, reader.Top)
         Closed(reader)
+    End Sub
+
+    <Fact>
+    Public Sub RecordsAddedInASessionAndANullRecordReadBackThenAndAfterReopening()
+        Dim spec As New CFileName
+        spec.SetFileSpec = NewFolder("session") & "lines.shp"
+        Dim writer As New CShapeFile
+        writer.SetFileSpec(spec, CShapeFile.OPENCREATE.CREATEIT, CShapeFile.SHAPEFILETYPE.typePolyLine)
+        Closed(writer)
+        Dim shapes As New CShapeFile
+        shapes.SetFileSpec(spec, CShapeFile.OPENCREATE.OPENIT)
+        Assert.Equal(0, shapes.Count)
+
+        Dim line As Object = New CPolyLine
+        line.Add(MakePart(1, 2, 3, 4))
+        shapes.Add(line)
+        Dim empty As Object = New CPolyLine
+        CType(empty, _IShape).MakeNull = True
+        shapes.Add(empty)
+
+        Assert.Equal(New Double() {1, 2, 3, 4}, Coordinates(CType(shapes.Item(1), CPolyLine).Item(1)))
+        Assert.True(CType(shapes.Item(2), _IShape).IsNull)
+        Closed(shapes)
+        shapes = New CShapeFile
+        shapes.SetFileSpec(spec, CShapeFile.OPENCREATE.OPENIT)
+        Assert.Equal(2, shapes.Count)
+        Assert.True(CType(shapes.Item(2), _IShape).IsNull)
+        Closed(shapes)
+    End Sub
+
+    <Fact>
+    Public Sub ASpecWhoseOnlyDotIsInAFolderIsRefused()
+        Dim spec As New CFileName
+        Dim raised As Integer
+        Try
+            spec.SetFileSpec = "C:\maps.old\plates"
+        Catch
+            raised = Err.Number
+        End Try
+        Assert.Equal(CInt(CFileName.C_FileName_ERRORS.invalidFileSpec), raised)
+    End Sub
+
+    <Fact>
+    Public Sub DistanceFindsTheNearestSegmentAwayFromTheNearestVertex()
+        ' (0, 3.5) is the nearest vertex, 2.5 away, but the edge along y = 0 is 1 away.
+        Dim here As _IShape = New CPoint With {.X = 0, .Y = 1}
+        Dim line As Object = New CPolyLine
+        line.Add(MakePart(-100, 0, 100, 0, 100, 3, 0, 3.5))
+        Dim ring As Object = New CPolygon
+        ring.Add(MakePart(-100, 0, 100, 0, 0, 3.5, -100, 0))
+
+        Assert.Equal(1.0, here.Distance(line), 9)
+        Assert.Equal(1.0, here.Distance(ring), 9)
     End Sub
 
     <Fact>
@@ -121,5 +166,49 @@ Public Class ShapeFileTests
         Assert.Equal("POINTS_1", rsShapes.Fields(0).Name)
         Assert.Equal(7.0, rsShapes.Fields(0).Value)
         Assert.Equal(3, rsShapes.Fields("POINTS").Value)
+    End Sub
+
+    <Fact>
+    Public Sub ReadShapeFileKeepsEveryPointOfAPartOfMoreThan50001()
+        Dim folder As String = NewFolder("coast")
+        Dim spec As New CFileName
+        spec.SetFileSpec = folder & "coast.shp"
+        Dim writer As New CShapeFile
+        writer.SetFileSpec(spec, CShapeFile.OPENCREATE.CREATEIT, CShapeFile.SHAPEFILETYPE.typePolyLine)
+        Dim coast As Object = New CPolyLine
+        coast.Add(MakePart(Enumerable.Range(0, 100004).Select(Function(k) k / 1000.0).ToArray()))
+        writer.Add(coast)
+        Closed(writer)
+        WriteDbf(folder & "coast.DBF", {"NAME"}, "C", {"Coast"})
+
+        Assert.Empty(Answered(Sub() Read_ShapeFile(folder & "coast.shp")))
+
+        rsShapes.MoveFirst()
+        Assert.Equal(50002, rsShapes.Fields("POINTS").Value)
+        Assert.Equal(CSng(100.003), CType(rsShapes.Fields("LatArray").Value, Single())(50001))
+        Assert.Equal("Coast", rsShapes.Fields("NAME").Value)
+    End Sub
+
+    <Fact>
+    Public Sub ReadShapeFileReportsALaterFailureAndRemovesTheTableCopy()
+        Dim folder As String = NewFolder("zfile")
+        For Each name As String In {"bare", "z"}
+            Dim spec As New CFileName
+            spec.SetFileSpec = folder & name & ".shp"
+            Dim writer As New CShapeFile
+            writer.SetFileSpec(spec, CShapeFile.OPENCREATE.CREATEIT, CShapeFile.SHAPEFILETYPE.typePolyLineZ)
+            Closed(writer)
+        Next
+        WriteDbf(folder & "z.DBF", {"NAME"}, "C")
+
+        ' Without a table its message comes first, and the unread type still reaches ErrHandler.
+        Dim captions As Collections.Generic.List(Of String) = Answered(Sub() Read_ShapeFile(folder & "bare.shp"))
+        Assert.Equal(2, captions.Count)
+        Assert.StartsWith("DBF Error", captions(0))
+        Assert.StartsWith("SHAPE Error", captions(1))
+        Assert.Null(rsShapes)
+
+        Assert.StartsWith("SHAPE Error", Assert.Single(Answered(Sub() Read_ShapeFile(folder & "z.shp"))))
+        Assert.False(File.Exists("C:/zfile/Jx23fxeZ.DBF"))
     End Sub
 End Class

@@ -85,6 +85,32 @@ Module TestFiles
         draw.Current = count
     End Function
 
+    ''' <summary>
+    ''' Closes a shapefile object's files through its own terminate routine, which nothing in
+    ''' the program calls.
+    ''' </summary>
+    Sub Closed(ByVal shapefile As CShapeFile)
+        GetType(CShapeFile).GetMethod("Class_Terminate_Renamed", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(shapefile, Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' Runs action, closing each message box that it shows, and gives the boxes' captions.
+    ''' </summary>
+    Function Answered(ByVal action As Action) As Collections.Generic.List(Of String)
+        Dim captions As New Collections.Generic.List(Of String)
+        Using ticker As New Timer With {.Interval = 50}
+            AddHandler ticker.Tick, Sub()
+                                        For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm").ToArray()
+                                            captions.Add(box.Text)
+                                            box.Close()
+                                        Next
+                                    End Sub
+            ticker.Start()
+            action()
+        End Using
+        Return captions
+    End Function
+
     Sub AssertNear(ByVal expected As Double, ByVal actual As Double, ByVal tolerance As Double)
         Assert.InRange(actual, expected - tolerance, expected + tolerance)
     End Sub
