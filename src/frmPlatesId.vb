@@ -7,13 +7,14 @@ Friend Class frmPlatesId
 		Dim j As Object
 		' The first line is skipped as a header, and each later line becomes one list entry.
 		FileOpen(45, PlateValues, OpenMode.Input)
-        ' An empty file fails at the header, and the file is still closed.
         Try
             j = LineInput(45)
             Do While Not EOF(45)
                 j = LineInput(45)
                 List1.Items.Add(j)
             Loop
+        Catch ex As System.IO.EndOfStreamException
+            ' An empty file has no header and no plates, so the list stays empty.
         Finally
             FileClose(45)
         End Try
