@@ -28,10 +28,9 @@ Public Class MapTests
     Private Delegate Function Projection(ByVal lon As Double, ByVal lat As Double) As Double()
 
     ''' <summary>
-    ''' Each outline point and each site marker stands where the projection puts it.
+    ''' The one outline drawn has the box of the two outline points where place puts them.
     ''' </summary>
-    Private Sub AssertDrawnBy(ByVal map As frmInteractive, ByVal place As Projection, ByVal folder As String)
-        Dim count As Integer = map.MDraw.Current
+    Private Sub AssertOutline(ByVal map As frmInteractive, ByVal place As Projection, ByVal folder As String)
         Dim a() As Double = place(30, 20)
         Dim b() As Double = place(40, 25)
         Dim outline() As Double = Assert.Single(NamedBoxes(map.MDraw, folder & "plate.gen"))
@@ -39,6 +38,14 @@ Public Class MapTests
         AssertNear(Math.Min(a(1), b(1)), outline(1), 1.5)
         AssertNear(Math.Max(a(0), b(0)), outline(2), 1.5)
         AssertNear(Math.Max(a(1), b(1)), outline(3), 1.5)
+    End Sub
+
+    ''' <summary>
+    ''' Each outline point and each site marker stands where the projection puts it.
+    ''' </summary>
+    Private Sub AssertDrawnBy(ByVal map As frmInteractive, ByVal place As Projection, ByVal folder As String)
+        Dim count As Integer = map.MDraw.Current
+        AssertOutline(map, place, folder)
         For Each site() As Double In {place(-20, 10), place(60, -30)}
             Dim expected() As Double = {site(0) - 40, site(1) - 40, site(0) + 40, site(1) + 40}
             Assert.Contains(Enumerable.Range(1, count), Function(k) Bounds(map.MDraw, k).Zip(expected, Function(x, y) Math.Abs(x - y)).Max() < 0.01)
@@ -117,13 +124,7 @@ Public Class MapTests
         Try
             map.Option2.Checked = True
 
-            Dim a() As Double = place(30, 20)
-            Dim b() As Double = place(40, 25)
-            Dim outline() As Double = Assert.Single(NamedBoxes(map.MDraw, folder & "plate.gen"))
-            AssertNear(Math.Min(a(0), b(0)), outline(0), 1.5)
-            AssertNear(Math.Min(a(1), b(1)), outline(1), 1.5)
-            AssertNear(Math.Max(a(0), b(0)), outline(2), 1.5)
-            AssertNear(Math.Max(a(1), b(1)), outline(3), 1.5)
+            AssertOutline(map, place, folder)
         Finally
             map.Close()
         End Try
