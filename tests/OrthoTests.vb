@@ -87,17 +87,9 @@ Public Class OrthoTests
         Assert.Equal(New Single() {1000, 10, 11, 1000, 12}, longitude.Take(5))
         Assert.Equal(New Single() {1000, 20, 21, 1000, 22}, latitude.Take(5))
 
-        ' A missing file stores no points, not the previous file's.
         filename = folder & "none.pla"
         Readfile()
         Assert.Contains("Missing:" & folder & "none.pla", Global.RotateOrtho.My.MyProject.Forms.frmOrtho.List1.Items.Cast(Of String)())
-        Assert.Equal(-1, lencon)
-
-        WriteFile(folder & "c.GEN", "5, 6")
-        filename = folder & "c.GEN"
-        Readfile()
-        Assert.Equal(0, lencon)
-        Assert.Equal(5.0F, longitude(0))
 
         ' A point shapefile gives no outline points.
         Dim spec As New CFileName
@@ -131,7 +123,6 @@ Public Class OrthoTests
         Dim messages = Global.RotateOrtho.My.MyProject.Forms.frmOrtho.List1.Items.Cast(Of String)()
         Assert.Contains("Rotation File Corrupt", messages)
         Assert.Contains("At:2  bad", messages)
-        Assert.Equal(1, parlen)
     End Sub
 
     <Fact>

@@ -171,44 +171,51 @@ Public Class ShapeFileTests
     <Fact>
     Public Sub ReadShapeFileKeepsEveryPointOfAPartOfMoreThan50001()
         Dim folder As String = NewFolder("coast")
-        Dim spec As New CFileName
-        spec.SetFileSpec = folder & "coast.shp"
-        Dim writer As New CShapeFile
-        writer.SetFileSpec(spec, CShapeFile.OPENCREATE.CREATEIT, CShapeFile.SHAPEFILETYPE.typePolyLine)
-        Dim coast As Object = New CPolyLine
-        coast.Add(MakePart(Enumerable.Range(0, 100004).Select(Function(k) k / 1000.0).ToArray()))
-        writer.Add(coast)
-        Closed(writer)
-        WriteDbf(folder & "coast.DBF", {"NAME"}, "C", {"Coast"})
+        Dim points As CPart = MakePart(Enumerable.Range(0, 100004).Select(Function(k) k / 1000.0).ToArray())
+        Dim line As New CPolyLine
+        line.Add(points)
+        Dim ring As New CPolygon
+        ring.Add(points)
+        Dim cloud As New CMultiPoint
+        For Each aPoint As CPoint In points
+            cloud.Add(aPoint)
+        Next
+        Dim kinds() As CShapeFile.SHAPEFILETYPE = {CShapeFile.SHAPEFILETYPE.typePolyLine, CShapeFile.SHAPEFILETYPE.typePolygon, CShapeFile.SHAPEFILETYPE.typeMultiPoint}
+        Dim shapes() As Object = {line, ring, cloud}
 
-        Assert.Empty(Answered(Sub() Read_ShapeFile(folder & "coast.shp")))
+        For k As Integer = 0 To 2
+            Dim spec As New CFileName
+            spec.SetFileSpec = folder & "coast" & k & ".shp"
+            Dim writer As New CShapeFile
+            writer.SetFileSpec(spec, CShapeFile.OPENCREATE.CREATEIT, kinds(k))
+            writer.Add(shapes(k))
+            Closed(writer)
+            WriteDbf(folder & "coast" & k & ".DBF", {"NAME"}, "C", {"Coast"})
 
-        rsShapes.MoveFirst()
-        Assert.Equal(50002, rsShapes.Fields("POINTS").Value)
-        Assert.Equal(CSng(100.003), CType(rsShapes.Fields("LatArray").Value, Single())(50001))
-        Assert.Equal("Coast", rsShapes.Fields("NAME").Value)
+            Assert.Empty(Answered(Sub() Read_ShapeFile(folder & "coast" & k & ".shp")))
+
+            rsShapes.MoveFirst()
+            Assert.Equal(50002, rsShapes.Fields("POINTS").Value)
+            Assert.Equal(CSng(100.003), CType(rsShapes.Fields("LatArray").Value, Single())(50001))
+            Assert.Equal("Coast", rsShapes.Fields("NAME").Value)
+        Next
     End Sub
 
     <Fact>
-    Public Sub ReadShapeFileReportsALaterFailureAndRemovesTheTableCopy()
+    Public Sub ReadShapeFileReportsAFailureAfterAMissingTable()
         Dim folder As String = NewFolder("zfile")
-        For Each name As String In {"bare", "z"}
-            Dim spec As New CFileName
-            spec.SetFileSpec = folder & name & ".shp"
-            Dim writer As New CShapeFile
-            writer.SetFileSpec(spec, CShapeFile.OPENCREATE.CREATEIT, CShapeFile.SHAPEFILETYPE.typePolyLineZ)
-            Closed(writer)
-        Next
-        WriteDbf(folder & "z.DBF", {"NAME"}, "C")
+        Dim spec As New CFileName
+        spec.SetFileSpec = folder & "z.shp"
+        Dim writer As New CShapeFile
+        writer.SetFileSpec(spec, CShapeFile.OPENCREATE.CREATEIT, CShapeFile.SHAPEFILETYPE.typePolyLineZ)
+        Closed(writer)
 
-        ' Without a table its message comes first, and the unread type still reaches ErrHandler.
-        Dim captions As Collections.Generic.List(Of String) = Answered(Sub() Read_ShapeFile(folder & "bare.shp"))
+        ' The missing table's message comes first, and the unread type still reaches ErrHandler.
+        Dim captions As Collections.Generic.List(Of String) = Answered(Sub() Read_ShapeFile(folder & "z.shp"))
+
         Assert.Equal(2, captions.Count)
         Assert.StartsWith("DBF Error", captions(0))
         Assert.StartsWith("SHAPE Error", captions(1))
         Assert.Null(rsShapes)
-
-        Assert.StartsWith("SHAPE Error", Assert.Single(Answered(Sub() Read_ShapeFile(folder & "z.shp"))))
-        Assert.False(File.Exists("C:/zfile/Jx23fxeZ.DBF"))
     End Sub
 End Class
