@@ -833,10 +833,10 @@ Friend Class CShapeFile
                 FILESIZES.IndexRecSize) + 1
         End If
 
-        ' FileLength is in 16-bit words, so FileLength * 2 is the .shx size in bytes, and the
-        ' last 8-byte entry starts 7 bytes before its end. With two records the file is 116
-        ' bytes: entry 2 at 109 passes, and entry 3 at 117 returns False.
-        If FPos > ShxMainFileHeader.FileLength * 2 - 7 Then
+        ' LOF is the .shx size in bytes, records added since open included, and the last 8-byte
+        ' entry starts 7 bytes before its end. With two records the file is 116 bytes: entry 2
+        ' at 109 passes, and entry 3 at 117 returns False.
+        If FPos > LOF(ShxFileHandle) - 7 Then
             Return False
         End If
 
@@ -904,8 +904,7 @@ Friend Class CShapeFile
     ''' <summary>
     ''' Writes the same 100-byte header to both files at their current position, which is the
     ''' start on create. FileCode and FileLength (50 words, the header alone) are swapped first
-    ''' so they land big-endian, and the .shx length is then kept unswapped in memory for
-    ''' FindOffset. Version and shapeType are written little-endian.
+    ''' so they land big-endian. Version and shapeType are written little-endian.
     ''' </summary>
     Private Sub PutMainHeaders()
 
@@ -947,7 +946,6 @@ Friend Class CShapeFile
 
         FilePut(ShpFileHandle, ShpMainFileHeader)
         FilePut(ShxFileHandle, ShxMainFileHeader)
-        ShxMainFileHeader.FileLength = FILESIZES.MainHeaderSize / 2
     End Sub
 
     ''' <summary>
@@ -967,8 +965,7 @@ Friend Class CShapeFile
         FilePut(ShpFileHandle, 0)
 
         FilePut(ShpFileHandle, Swap_32(LOF(ShpFileHandle) / 2), HEADEROFFSETS.FileLength)
-        ShxMainFileHeader.FileLength = LOF(ShxFileHandle) / 2
-        FilePut(ShxFileHandle, Swap_32(ShxMainFileHeader.FileLength), HEADEROFFSETS.FileLength)
+        FilePut(ShxFileHandle, Swap_32(LOF(ShxFileHandle) / 2), HEADEROFFSETS.FileLength)
 
         RecordCount += 1
     End Sub
@@ -1000,8 +997,7 @@ Friend Class CShapeFile
         FilePut(ShpFileHandle, Swap_32(LOF(ShpFileHandle) / 2), HEADEROFFSETS.FileLength)
         ' FileLength in both headers is set in 16-bit words at byte 25. These positioned
         ' writes move the file pointer, so each record's first write must again give LOF + 1.
-        ShxMainFileHeader.FileLength = LOF(ShxFileHandle) / 2
-        FilePut(ShxFileHandle, Swap_32(ShxMainFileHeader.FileLength), HEADEROFFSETS.FileLength)
+        FilePut(ShxFileHandle, Swap_32(LOF(ShxFileHandle) / 2), HEADEROFFSETS.FileLength)
 
         ' Counted before PutExtent, which takes RecordCount = 1 to mean the first record.
         RecordCount += 1
@@ -1093,8 +1089,7 @@ Friend Class CShapeFile
         Next aPart
 
         FilePut(ShpFileHandle, Swap_32(LOF(ShpFileHandle) / 2), HEADEROFFSETS.FileLength)
-        ShxMainFileHeader.FileLength = LOF(ShxFileHandle) / 2
-        FilePut(ShxFileHandle, Swap_32(ShxMainFileHeader.FileLength), HEADEROFFSETS.FileLength)
+        FilePut(ShxFileHandle, Swap_32(LOF(ShxFileHandle) / 2), HEADEROFFSETS.FileLength)
 
         RecordCount += 1
 
@@ -1182,8 +1177,7 @@ Friend Class CShapeFile
         Next aPart
 
         FilePut(ShpFileHandle, Swap_32(LOF(ShpFileHandle) / 2), HEADEROFFSETS.FileLength)
-        ShxMainFileHeader.FileLength = LOF(ShxFileHandle) / 2
-        FilePut(ShxFileHandle, Swap_32(ShxMainFileHeader.FileLength), HEADEROFFSETS.FileLength)
+        FilePut(ShxFileHandle, Swap_32(LOF(ShxFileHandle) / 2), HEADEROFFSETS.FileLength)
 
         RecordCount += 1
 
@@ -1229,8 +1223,7 @@ Friend Class CShapeFile
         Next aPoint
 
         FilePut(ShpFileHandle, Swap_32(LOF(ShpFileHandle) / 2), HEADEROFFSETS.FileLength)
-        ShxMainFileHeader.FileLength = LOF(ShxFileHandle) / 2
-        FilePut(ShxFileHandle, Swap_32(ShxMainFileHeader.FileLength), HEADEROFFSETS.FileLength)
+        FilePut(ShxFileHandle, Swap_32(LOF(ShxFileHandle) / 2), HEADEROFFSETS.FileLength)
 
         RecordCount += 1
 
