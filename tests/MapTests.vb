@@ -28,6 +28,15 @@ Public Class MapTests
     Private Delegate Function Projection(ByVal lon As Double, ByVal lat As Double) As Double()
 
     ''' <summary>
+    ''' Where the Galls projection puts a longitude and latitude on map, in picture twips.
+    ''' </summary>
+    Private Function Galls(ByVal map As frmInteractive, ByVal lon As Double, ByVal lat As Double) As Double()
+        Dim circ As Double = map.MDraw.OrigHeight / 6
+        Return {map.MDraw.OrigWidth / 2 + 2 * Math.PI * circ * Math.Cos(45 * Degree) / 360 * lon,
+                map.MDraw.OrigHeight / 2 - circ * Math.Sin(lat * Degree) * (1 + Math.Cos(45 * Degree)) / (1 + Math.Cos(lat * Degree))}
+    End Function
+
+    ''' <summary>
     ''' The one outline drawn has the box of the two outline points where place puts them.
     ''' </summary>
     Private Sub AssertOutline(ByVal map As frmInteractive, ByVal place As Projection, ByVal folder As String)
@@ -69,8 +78,7 @@ Public Class MapTests
 
             map.Option2.Checked = True
 
-            Dim BB As Double = 2 * Math.PI * circ * Math.Cos(45 * Degree) / 360
-            AssertDrawnBy(map, Function(lon, lat) {cr + BB * lon, ct - circ * Math.Sin(lat * Degree) * (1 + Math.Cos(45 * Degree)) / (1 + Math.Cos(lat * Degree))}, folder)
+            AssertDrawnBy(map, Function(lon, lat) Galls(map, lon, lat), folder)
         Finally
             map.Close()
         End Try
@@ -108,8 +116,6 @@ Public Class MapTests
     Public Sub AFutureTimeStaysInTheFutureWhenTheProjectionChanges()
         Dim folder As String = NewFolder("future")
         Dim map As frmInteractive = OpenedMap(folder, "-10")
-        Dim circ As Double = map.MDraw.OrigHeight / 6
-        Dim BB As Double = 2 * Math.PI * circ * Math.Cos(45 * Degree) / 360
         ' -10 Ma is twice the 5 Ma rotation backwards: -15 degrees about latitude 0, longitude 90.
         Dim c As Double = Math.Cos(-15 * Degree)
         Dim sn As Double = Math.Sin(-15 * Degree)
@@ -117,9 +123,7 @@ Public Class MapTests
                                       Dim x As Double = Math.Cos(lat * Degree) * Math.Cos(lon * Degree)
                                       Dim y As Double = Math.Cos(lat * Degree) * Math.Sin(lon * Degree)
                                       Dim z As Double = Math.Sin(lat * Degree)
-                                      Dim lat2 As Double = Math.Asin(z * c - x * sn)
-                                      Return {map.MDraw.OrigWidth / 2 + BB * Math.Atan2(y, x * c + z * sn) / Degree,
-                                              map.MDraw.OrigHeight / 2 - circ * Math.Sin(lat2) * (1 + Math.Cos(45 * Degree)) / (1 + Math.Cos(lat2))}
+                                      Return Galls(map, Math.Atan2(y, x * c + z * sn) / Degree, Math.Asin(z * c - x * sn) / Degree)
                                   End Function
         Try
             map.Option2.Checked = True
