@@ -215,11 +215,11 @@ Friend Class frmInteractive
 
                     ' The parallel ends are 180 × BB either side of cr, matching the outermost
                     ' meridians.
-                    x1 = (cr - (3.14159265358979 * circ * fc * Math.Cos(0.7853981633974475))) - ((zy * fc) * 2)
-                    a9 = (cr + (3.14159265358979 * circ * fc * Math.Cos(0.7853981633974475))) - ((zy * fc) * 2)
+                    x1 = (cr - (pi * circ * fc * Math.Cos(0.7853981633974475))) - ((zy * fc) * 2)
+                    a9 = (cr + (pi * circ * fc * Math.Cos(0.7853981633974475))) - ((zy * fc) * 2)
                     ' This is Gall's stereographic latitude, (1 + cos 45°) sin φ / (1 + cos φ). At
                     ' 30° it gives 0.457 × circ.
-                    latsav = (circ * fc * Math.Sin(lineofit * 0.017453292519943278)) * (1 + Math.Cos(0.7853981633974475)) / (1 + Math.Cos(lineofit * 0.017453292519943278))
+                    latsav = (circ * fc * Math.Sin(lineofit * RADPERDEG)) * (1 + Math.Cos(0.7853981633974475)) / (1 + Math.Cos(lineofit * RADPERDEG))
                     y1 = ct + latsav
                     y1 = y1 + ((zx * fc) * 2)
                     o9 = y1
@@ -510,15 +510,15 @@ Friend Class frmInteractive
 
                     ' X2 is the vertical offset and Y2 the horizontal one, in the same swapped
                     ' order as line5000.
-                    Y2 = (0.4 * circ * 2 * Math.Sqrt(2) * (Math.Cos(((RDIP * 0.017453292519943278)))) * (((RPITCH * 0.017453292519943278) / 3.14159265358979)) * -1)
-                    X2 = (0.4 * circ * Math.Sqrt(2)) * (Math.Sin((RDIP * 0.017453292519943278)))
+                    Y2 = (0.4 * circ * 2 * Math.Sqrt(2) * (Math.Cos(((RDIP * RADPERDEG)))) * (((RPITCH * RADPERDEG) / pi)) * -1)
+                    X2 = (0.4 * circ * Math.Sqrt(2)) * (Math.Sin((RDIP * RADPERDEG)))
 
                 ElseIf cnet = "galls" Then
 
                     'longitude
                     BB = (6.28318530717958 * circ * (Math.Cos(0.7853981633974475))) / 360
                     'latitude
-                    AA = (circ * (Math.Sin(RDIP * 0.017453292519943278)) * (1 + Math.Cos(0.7853981633974475))) / (1 + Math.Cos(RDIP * 0.017453292519943278))
+                    AA = (circ * (Math.Sin(RDIP * RADPERDEG)) * (1 + Math.Cos(0.7853981633974475))) / (1 + Math.Cos(RDIP * RADPERDEG))
 
                     Y2 = (((-1 * BB) * RPITCH) / 2)
                     X2 = AA / 2
@@ -527,8 +527,8 @@ Friend Class frmInteractive
 
                     ' For example, with circ 2000, longitude 90 on the equator gives Y2 = 0.4 ×
                     ' 2000 × π/2 ≈ 1257, which after doubling is drawn 2513 units right of cr.
-                    Y2 = (0.4 * circ * RPITCH * 0.017453292519943278 * Math.Cos(RDIP * 0.017453292519943278) * -1)
-                    X2 = (0.4 * circ * RDIP * 0.017453292519943278)
+                    Y2 = (0.4 * circ * RPITCH * RADPERDEG * Math.Cos(RDIP * RADPERDEG) * -1)
+                    X2 = (0.4 * circ * RDIP * RADPERDEG)
 
 
                 End If
@@ -630,19 +630,19 @@ dontdraw2:
         px = X
 
         If cnet = "moll" Then
-            Y2 = (0.4 * circ * 2 * Math.Sqrt(2) * (Math.Cos((A * 0.017453292519943278))) * ((O * 0.017453292519943278) / 3.14159265358979)) * -1
-            X2 = (0.4 * circ * Math.Sqrt(2)) * (Math.Sin((A * 0.017453292519943278)))
+            Y2 = (0.4 * circ * 2 * Math.Sqrt(2) * (Math.Cos((A * RADPERDEG))) * ((O * RADPERDEG) / pi)) * -1
+            X2 = (0.4 * circ * Math.Sqrt(2)) * (Math.Sin((A * RADPERDEG)))
         ElseIf cnet = "galls" Then
             'longitude
             BB = (6.28318530717958 * circ * (Math.Cos(0.7853981633974475))) / 360
             'latitude
-            AA = (circ * (Math.Sin(A * 0.017453292519943278)) * (1 + Math.Cos(0.7853981633974475))) / (1 + Math.Cos(A * 0.017453292519943278))
+            AA = (circ * (Math.Sin(A * RADPERDEG)) * (1 + Math.Cos(0.7853981633974475))) / (1 + Math.Cos(A * RADPERDEG))
 
             Y2 = (((-1 * BB) * O) / 2)
             X2 = AA / 2
         Else
-            Y2 = (0.4 * circ * O * 0.017453292519943278 * Math.Cos(A * 0.017453292519943278)) * -1
-            X2 = (0.4 * circ * A * 0.017453292519943278)
+            Y2 = (0.4 * circ * O * RADPERDEG * Math.Cos(A * RADPERDEG)) * -1
+            X2 = (0.4 * circ * A * RADPERDEG)
         End If
 
         x3 = X2 * fc
@@ -698,19 +698,19 @@ dontdraw2:
         OOy2 = a9
 
         If cnet = "moll" Then
-            Y2 = (0.4 * circ * 2 * Math.Sqrt(2) * (Math.Cos((OOy2 * 0.017453292519943278))) * ((OOx2 * 0.017453292519943278) / 3.14159265358979)) * -1
-            X2 = (0.4 * circ * Math.Sqrt(2)) * (Math.Sin((OOy2 * 0.017453292519943278)))
+            Y2 = (0.4 * circ * 2 * Math.Sqrt(2) * (Math.Cos((OOy2 * RADPERDEG))) * ((OOx2 * RADPERDEG) / pi)) * -1
+            X2 = (0.4 * circ * Math.Sqrt(2)) * (Math.Sin((OOy2 * RADPERDEG)))
         ElseIf cnet = "galls" Then
             'longitude
             BB = (6.28318530717958 * circ * (Math.Cos(0.7853981633974475))) / 360
             'latitude
-            AA = (circ * (Math.Sin(OOy2 * 0.017453292519943278)) * (1 + Math.Cos(0.7853981633974475))) / (1 + Math.Cos(OOy2 * 0.017453292519943278))
+            AA = (circ * (Math.Sin(OOy2 * RADPERDEG)) * (1 + Math.Cos(0.7853981633974475))) / (1 + Math.Cos(OOy2 * RADPERDEG))
 
             Y2 = (((-1 * BB) * OOx2) / 2)
             X2 = AA / 2
         Else
-            Y2 = (0.4 * circ * OOx2 * 0.017453292519943278 * Math.Cos(OOy2 * 0.017453292519943278)) * -1
-            X2 = (0.4 * circ * OOy2 * 0.017453292519943278)
+            Y2 = (0.4 * circ * OOx2 * RADPERDEG * Math.Cos(OOy2 * RADPERDEG)) * -1
+            X2 = (0.4 * circ * OOy2 * RADPERDEG)
         End If
 
 
@@ -793,8 +793,8 @@ dontdraw2:
         Else
 
 
-            y2 = (OOY2 * Math.Cos(ci * 0.017453292519943278)) + (OOx2 * Math.Sin(ci * 0.017453292519943278))
-            x3 = (OOx2 * Math.Cos(ci * 0.017453292519943278)) - (OOY2 * Math.Sin(ci * 0.017453292519943278))
+            y2 = (OOY2 * Math.Cos(ci * RADPERDEG)) + (OOx2 * Math.Sin(ci * RADPERDEG))
+            x3 = (OOx2 * Math.Cos(ci * RADPERDEG)) - (OOY2 * Math.Sin(ci * RADPERDEG))
         End If
 
         x1 = cr + (x3 * 2)
@@ -817,21 +817,21 @@ dontdraw2:
         Dim AA As Object
         If cnet = "m" Then
             BB = ((6.28318530717958 * circ * (Math.Cos(0.7853981633974475))) / 360)
-            AA = (circ * (Math.Sin(A * 0.017453292519943278)) * (1 + Math.Cos(0.7853981633974475))) / (1 + Math.Cos(A * 0.017453292519943278))
+            AA = (circ * (Math.Sin(A * RADPERDEG)) * (1 + Math.Cos(0.7853981633974475))) / (1 + Math.Cos(A * RADPERDEG))
             Y = ((-1 * BB) * O) / 2
             X = AA / 2
 
 
         ElseIf cnet = "mSanson" Then
 
-            Y = (0.4 * circ * O * 0.017453292519943278 * (Math.Cos((A * 0.017453292519943278)))) * -1
-            X = (0.4 * circ * A * 0.017453292519943278)
+            Y = (0.4 * circ * O * RADPERDEG * (Math.Cos((A * RADPERDEG)))) * -1
+            X = (0.4 * circ * A * RADPERDEG)
 
 
         ElseIf cnet = "moll" Then
 
-            Y = (0.4 * circ * 2 * Math.Sqrt(2) * (Math.Cos((A * 0.017453292519943278))) * ((O * 0.017453292519943278) / 3.14159265358979)) * -1
-            X = (0.4 * circ * Math.Sqrt(2)) * (Math.Sin((A * 0.017453292519943278)))
+            Y = (0.4 * circ * 2 * Math.Sqrt(2) * (Math.Cos((A * RADPERDEG))) * ((O * RADPERDEG) / pi)) * -1
+            X = (0.4 * circ * Math.Sqrt(2)) * (Math.Sin((A * RADPERDEG)))
 
         Else
 
