@@ -98,7 +98,7 @@ Friend Class CPart
     ''' </summary>
     Public Sub Add(ByVal aPoint As CPoint)
         ' This method is used to add a point to a part
-        If Not TypeName(aPoint) = "CPoint" Then Err.Raise(&H8004020F, "CPart::Add", "CPart can only accept objects of type CPoint")
+        If Not TypeName(aPoint) = "CPoint" Then Err.Raise(IShape.ERRORCODES.InvalidObject, "CPart::Add", "CPart can only accept objects of type CPoint")
 
         ' The first point sets the extent through Make, with that point as both corners; later
         ' points only widen it.
@@ -243,7 +243,7 @@ Friend Class CMultiPoint
             End If
         Else
             ' Raising stops here, so the point is never added to MULTIP.
-            Err.Raise(&H8004020F, "CMultiPoint::Add", "CMultiPoint Add can only accept objects of type CPoints")
+            Err.Raise(IShape.ERRORCODES.InvalidObject, "CMultiPoint::Add", "CMultiPoint Add can only accept objects of type CPoints")
         End If
         MULTIP.Add(aPoint)
 
@@ -396,7 +396,7 @@ Friend Class CPoint
 
         ' Either side being null raises before any measuring starts.
         If theShape.IsNull Or NullShape Then
-            Err.Raise(&H80040212, "CPoint::IShape_Distance", "Cannot compute distance to a null shape")
+            Err.Raise(IShape.ERRORCODES.NullShape, "CPoint::IShape_Distance", "Cannot compute distance to a null shape")
         End If
         ' Dispatch matches the exact type name. Any other shape leaves the result at the
         ' Double default, 0.

@@ -240,7 +240,7 @@ Friend Class CShapeFile
         ' of file, and old content would otherwise sit between the new header and the new
         ' records.
         If Not ShxExists And (status = OPENCREATE.OPENIT) Then
-            Err.Raise(vbObjectError + 524, "C_ShapeFile::SetFileSpec", "The specified file " & CFileName_Renamed.GetFileSpec & " does not exist.")
+            Err.Raise(IShape.ERRORCODES.FileDoesNotExist, "C_ShapeFile::SetFileSpec", "The specified file " & CFileName_Renamed.GetFileSpec & " does not exist.")
         ElseIf ShxExists And (status = OPENCREATE.CREATEIT) Then
             ' delete the existing file
             Kill(CFileName_Renamed.GetFileSpec)
@@ -255,7 +255,7 @@ Friend Class CShapeFile
         End If
 
         If Not ShpExists And (status = OPENCREATE.OPENIT) Then
-            Err.Raise(vbObjectError + 524, "C_ShapeFile::SetFileSpec", "The specified file " & CFileName_Renamed.GetFileSpec & " does not exist.")
+            Err.Raise(IShape.ERRORCODES.FileDoesNotExist, "C_ShapeFile::SetFileSpec", "The specified file " & CFileName_Renamed.GetFileSpec & " does not exist.")
         ElseIf ShpExists And (status = OPENCREATE.CREATEIT) Then
             ' delete the existing file
             Kill(CFileName_Renamed.GetFileSpec)
@@ -296,7 +296,7 @@ Friend Class CShapeFile
 
             If ShxMainFileHeader.FileCode <> shpFileCode Then
                 FileClose(ShxFileHandle, ShpFileHandle)
-                Err.Raise(vbObjectError + 519, "C_ShapeFile::SetFileSpec", "The shx file has an invalid shape code in the main header.")
+                Err.Raise(IShape.ERRORCODES.InvalidShapeFile, "C_ShapeFile::SetFileSpec", "The shx file has an invalid shape code in the main header.")
             End If
 
             ' read main shp header
@@ -322,7 +322,7 @@ Friend Class CShapeFile
             'check filecode
             If ShpMainFileHeader.FileCode <> shpFileCode Then
                 FileClose(ShpFileHandle, ShxFileHandle)
-                Err.Raise(vbObjectError + 519, "C_ShapeFile::SetFileSpec", "The shp file has an invalid shape code in the main header.")
+                Err.Raise(IShape.ERRORCODES.InvalidShapeFile, "C_ShapeFile::SetFileSpec", "The shp file has an invalid shape code in the main header.")
             End If
 
 
@@ -339,7 +339,7 @@ Friend Class CShapeFile
 
             ' check for ShapeType argument
             If aShapeType = SHAPEFILETYPE.typeNullShape Then
-                Err.Raise(vbObjectError + 525, "C_ShapeFile::SetFileSpec", "The ShapeType argument is not optional when argument status is CREATEIT")
+                Err.Raise(IShape.ERRORCODES.ArgNotOptional, "C_ShapeFile::SetFileSpec", "The ShapeType argument is not optional when argument status is CREATEIT")
             Else
                 shapeType = aShapeType
             End If
@@ -372,7 +372,7 @@ Friend Class CShapeFile
         Select Case TypeName(aShape)
             Case "CPoint"
                 If shapeType <> SHAPEFILETYPE.typePoint Then
-                    Err.Raise(vbObjectError + 528, "CShapeFile::Add", "Cannot add type CPoint to a ShapeFile initialized as other type")
+                    Err.Raise(IShape.ERRORCODES.CollectionERROR, "CShapeFile::Add", "Cannot add type CPoint to a ShapeFile initialized as other type")
                 Else
                     If TestShape.IsNull Then
                         PutNull()
@@ -382,7 +382,7 @@ Friend Class CShapeFile
                 End If
             Case "CPolyLine"
                 If shapeType <> SHAPEFILETYPE.typePolyLine Then
-                    Err.Raise(vbObjectError + 528, "CShapeFile::Add", "Cannot add type CPolyline to a ShapeFile initialized as other type")
+                    Err.Raise(IShape.ERRORCODES.CollectionERROR, "CShapeFile::Add", "Cannot add type CPolyline to a ShapeFile initialized as other type")
                 Else
                     If TestShape.IsNull Then
                         PutNull()
@@ -392,7 +392,7 @@ Friend Class CShapeFile
                 End If
             Case "CPolygon"
                 If shapeType <> SHAPEFILETYPE.typePolygon Then
-                    Err.Raise(vbObjectError + 528, "CShapeFile::Add", "Cannot add type CPolygon to a ShapeFile initialized as other type")
+                    Err.Raise(IShape.ERRORCODES.CollectionERROR, "CShapeFile::Add", "Cannot add type CPolygon to a ShapeFile initialized as other type")
                 Else
 
                     If TestShape.IsNull Then
@@ -403,7 +403,7 @@ Friend Class CShapeFile
                 End If
             Case "CMultiPoint"
                 If shapeType <> SHAPEFILETYPE.typeMultiPoint Then
-                    Err.Raise(vbObjectError + 528, "CShapeFile::Add", "Cannot add type CMultiPoint to a ShapeFile initialized as other type")
+                    Err.Raise(IShape.ERRORCODES.CollectionERROR, "CShapeFile::Add", "Cannot add type CMultiPoint to a ShapeFile initialized as other type")
                 Else
                     If TestShape.IsNull Then
                         PutNull()
@@ -412,7 +412,7 @@ Friend Class CShapeFile
                     End If
                 End If
             Case Else
-                Err.Raise(vbObjectError + 529, "CShapeFile::Add", "Invalid shape type")
+                Err.Raise(IShape.ERRORCODES.InvalidShapeType, "CShapeFile::Add", "Invalid shape type")
         End Select
     End Sub
 
@@ -440,7 +440,7 @@ Friend Class CShapeFile
 
                 ' check shape type agaist class's
                 If recShapeType <> shapeType And recShapeType <> SHAPEFILETYPE.typeNullShape Then
-                    Err.Raise(vbObjectError + 526, "CShapeFile::ReadPoint", "A shape type does not match main header type.")
+                    Err.Raise(IShape.ERRORCODES.ShapeNotMatch, "CShapeFile::ReadPoint", "A shape type does not match main header type.")
 
                 ElseIf recShapeType = SHAPEFILETYPE.typeNullShape Then
 
@@ -463,11 +463,11 @@ Friend Class CShapeFile
 
             Else
 
-                Err.Raise(vbObjectError + 517, "CShapeFile::ReadPoint", "Index Record does not match main file Record")
+                Err.Raise(IShape.ERRORCODES.RecordsNotMatch, "CShapeFile::ReadPoint", "Index Record does not match main file Record")
 
             End If
         Else
-            Err.Raise(vbObjectError + 518, "CShapeFile::ReadPoint", "The offset read from index file is larger then the mainfile size")
+            Err.Raise(IShape.ERRORCODES.OffsetPastEOF, "CShapeFile::ReadPoint", "The offset read from index file is larger then the mainfile size")
         End If
 
         ReadPoint = rValue
@@ -509,7 +509,7 @@ Friend Class CShapeFile
 
                 ' check shape type agaist class's
                 If recShapeType <> shapeType And recShapeType <> SHAPEFILETYPE.typeNullShape Then
-                    Err.Raise(vbObjectError + 526, "CShapeFile::ReadPolygon", "A shape type does not match main header type.")
+                    Err.Raise(IShape.ERRORCODES.ShapeNotMatch, "CShapeFile::ReadPolygon", "A shape type does not match main header type.")
 
                 ElseIf recShapeType = SHAPEFILETYPE.typeNullShape Then
 
@@ -544,7 +544,7 @@ Friend Class CShapeFile
                 ' a damaged file then raises 527 instead of allocating or reading past the
                 ' end.
                 If Not CountsFitFile(NumParts, NumPoints) Then
-                    Err.Raise(vbObjectError + 527, "CShapeFile::ReadPolyLine", "The part or point count does not fit the main file.")
+                    Err.Raise(IShape.ERRORCODES.InvalidObject, "CShapeFile::ReadPolyLine", "The part or point count does not fit the main file.")
                 End If
 
                 ' Sized first because FileGet fills exactly as many integers as the array
@@ -556,7 +556,7 @@ Friend Class CShapeFile
                 ' Each start must lie within 0..NumPoints and must not go backwards, so the
                 ' loops below never read more than NumPoints pairs.
                 If Not PartIndexesValid(parts, NumPoints) Then
-                    Err.Raise(vbObjectError + 527, "CShapeFile::ReadPolyLine", "The part indexes do not match the point count.")
+                    Err.Raise(IShape.ERRORCODES.InvalidObject, "CShapeFile::ReadPolyLine", "The part indexes do not match the point count.")
                 End If
 
                 ' Points are read in sequence. Part k runs from parts(k) up to the next start,
@@ -587,10 +587,10 @@ Friend Class CShapeFile
                 Next
                 rValue = nVal
             Else
-                Err.Raise(vbObjectError + 517, "CShapeFile::ReadPolyLine", "Index Record does not match main file Record")
+                Err.Raise(IShape.ERRORCODES.RecordsNotMatch, "CShapeFile::ReadPolyLine", "Index Record does not match main file Record")
             End If
         Else
-            Err.Raise(vbObjectError + 518, "CShapeFile::ReadPolyLine", "The offset read from index file is larger then the mainfile size")
+            Err.Raise(IShape.ERRORCODES.OffsetPastEOF, "CShapeFile::ReadPolyLine", "The offset read from index file is larger then the mainfile size")
         End If
 
         ReadPolyLine = rValue
@@ -627,7 +627,7 @@ Friend Class CShapeFile
 
                 ' check shape type agaist class's
                 If recShapeType <> shapeType And recShapeType <> SHAPEFILETYPE.typeNullShape Then
-                    Err.Raise(vbObjectError + 526, "CShapeFile::ReadPolygon", "A shape type does not match main header type.")
+                    Err.Raise(IShape.ERRORCODES.ShapeNotMatch, "CShapeFile::ReadPolygon", "A shape type does not match main header type.")
 
                 ElseIf recShapeType = SHAPEFILETYPE.typeNullShape Then
 
@@ -663,7 +663,7 @@ Friend Class CShapeFile
                 FileGet(ShpFileHandle, NumPoints)
 
                 If Not CountsFitFile(NumParts, NumPoints) Then
-                    Err.Raise(vbObjectError + 527, "CShapeFile::ReadPolygon", "The part or point count does not fit the main file.")
+                    Err.Raise(IShape.ERRORCODES.InvalidObject, "CShapeFile::ReadPolygon", "The part or point count does not fit the main file.")
                 End If
 
                 Dim parts(NumParts - 1) As Integer
@@ -671,7 +671,7 @@ Friend Class CShapeFile
                 FileGet(ShpFileHandle, parts)
 
                 If Not PartIndexesValid(parts, NumPoints) Then
-                    Err.Raise(vbObjectError + 527, "CShapeFile::ReadPolygon", "The part indexes do not match the point count.")
+                    Err.Raise(IShape.ERRORCODES.InvalidObject, "CShapeFile::ReadPolygon", "The part indexes do not match the point count.")
                 End If
 
                 For k = 0 To NumParts - 1
@@ -713,10 +713,10 @@ Friend Class CShapeFile
                 rValue = nVal
 
             Else
-                Err.Raise(vbObjectError + 517, "CShapeFile::ReadPolygon", "Index Record does not match main file Record")
+                Err.Raise(IShape.ERRORCODES.RecordsNotMatch, "CShapeFile::ReadPolygon", "Index Record does not match main file Record")
             End If
         Else
-            Err.Raise(vbObjectError + 518, "CShapeFile::ReadPolygon", "The offset read from index file is larger then the mainfile size")
+            Err.Raise(IShape.ERRORCODES.OffsetPastEOF, "CShapeFile::ReadPolygon", "The offset read from index file is larger then the mainfile size")
         End If
 
         ReadPolygon = rValue
@@ -753,7 +753,7 @@ Friend Class CShapeFile
 
                 ' check shape type agaist class's
                 If recShapeType <> shapeType And recShapeType <> SHAPEFILETYPE.typeNullShape Then
-                    Err.Raise(vbObjectError + 526, "C_ShapeFile::ReadPolys", "A shape type does not match main header type.")
+                    Err.Raise(IShape.ERRORCODES.ShapeNotMatch, "C_ShapeFile::ReadPolys", "A shape type does not match main header type.")
 
                 ElseIf recShapeType = SHAPEFILETYPE.typeNullShape Then
 
@@ -785,7 +785,7 @@ Friend Class CShapeFile
                 ' With zero parts, only the 16 bytes per point are checked against the rest of
                 ' the file.
                 If Not CountsFitFile(0, nPoints) Then
-                    Err.Raise(vbObjectError + 527, "C_ShapeFile::ReadMultiPoint", "The point count does not fit the main file.")
+                    Err.Raise(IShape.ERRORCODES.InvalidObject, "C_ShapeFile::ReadMultiPoint", "The point count does not fit the main file.")
                 End If
 
                 For i = 0 To nPoints - 1
@@ -806,10 +806,10 @@ Friend Class CShapeFile
                 rValue = nVal
 
             Else
-                Err.Raise(vbObjectError + 517, "CShape_IO::ReadMultiPoint", "Index Record does not match main file Record")
+                Err.Raise(IShape.ERRORCODES.RecordsNotMatch, "CShape_IO::ReadMultiPoint", "Index Record does not match main file Record")
             End If
         Else
-            Err.Raise(vbObjectError + 518, "C_ShapeFile::ReadMultiPoint", "The offset read from index file is larger then the mainfile size")
+            Err.Raise(IShape.ERRORCODES.OffsetPastEOF, "C_ShapeFile::ReadMultiPoint", "The offset read from index file is larger then the mainfile size")
         End If
 
         ReadMultiPoint = rValue
@@ -1278,15 +1278,15 @@ Friend Class CShapeFile
         ' now write if needed
         If SetBounds Then
             ' get bounds from shape
-            FilePut(ShpFileHandle, Extent.Right_Renamed, 53)
-            FilePut(ShpFileHandle, Extent.Left_Renamed, 37)
-            FilePut(ShpFileHandle, Extent.Top, 61)
-            FilePut(ShpFileHandle, Extent.Bottom, 45)
+            FilePut(ShpFileHandle, Extent.Right_Renamed, HEADEROFFSETS.Xmax)
+            FilePut(ShpFileHandle, Extent.Left_Renamed, HEADEROFFSETS.Xmin)
+            FilePut(ShpFileHandle, Extent.Top, HEADEROFFSETS.Ymax)
+            FilePut(ShpFileHandle, Extent.Bottom, HEADEROFFSETS.Ymin)
 
-            FilePut(ShxFileHandle, Extent.Right_Renamed, 53)
-            FilePut(ShxFileHandle, Extent.Left_Renamed, 37)
-            FilePut(ShxFileHandle, Extent.Top, 61)
-            FilePut(ShxFileHandle, Extent.Bottom, 45)
+            FilePut(ShxFileHandle, Extent.Right_Renamed, HEADEROFFSETS.Xmax)
+            FilePut(ShxFileHandle, Extent.Left_Renamed, HEADEROFFSETS.Xmin)
+            FilePut(ShxFileHandle, Extent.Top, HEADEROFFSETS.Ymax)
+            FilePut(ShxFileHandle, Extent.Bottom, HEADEROFFSETS.Ymin)
         End If
 
     End Sub

@@ -52,7 +52,7 @@ Friend Class CPolygon
                 If aPart.Top > Extent.Top Then Extent.Top = aPart.Top
             End If
         Else
-            Err.Raise(&H8004020F, "CPolygon::Add", "CPolygon Add can only accept objects of type CPart")
+            Err.Raise(IShape.ERRORCODES.InvalidObject, "CPolygon::Add", "CPolygon Add can only accept objects of type CPart")
         End If
 
         ' The part is appended only after the extent is updated, because the Count = 0 test
@@ -204,7 +204,7 @@ Friend Class CPolyLine
                 If aPart.Top > Extent.Top Then Extent.Top = aPart.Top
             End If
         Else
-            Err.Raise(&H8004020F, "CPolyLine::Add", "CPolyLine Add can only accept objects of type CPart")
+            Err.Raise(IShape.ERRORCODES.InvalidObject, "CPolyLine::Add", "CPolyLine Add can only accept objects of type CPart")
         End If
 
         ' The part is appended only after the extent update, so the Count = 0 test sees the
