@@ -200,7 +200,7 @@ SkipDBF:
 
             If rsDBF.State = ADODB.ObjectStateEnum.adStateOpen Then
                 rsDBF.MoveFirst()
-                anumfields = rsDBF.Fields.Count - 1
+                aNumFields = rsDBF.Fields.Count - 1
 
             End If
         End If
@@ -232,7 +232,7 @@ SkipDBF:
                             .Fields("part").Value = 1
                             ' Fields are copied by index. This relies on the DBF columns having
                             ' been appended first.
-                            For j = 0 To ANumFields
+                            For j = 0 To aNumFields
                                 On Error Resume Next
 
                                 .Fields(j).Value = rsDBF.Fields(j).Value
@@ -282,7 +282,7 @@ SkipDBF:
                             'Fill in shape number ,  shape part number and point number
                             .Fields("SHP").Value = i
                             .Fields("part").Value = 1
-                            For j = 0 To ANumFields
+                            For j = 0 To aNumFields
                                 On Error Resume Next
 
                                 .Fields(j).Value = rsDBF.Fields(j).Value
@@ -346,7 +346,7 @@ SkipDBF:
                                 'Fill in shape number ,  shape part number and point number
                                 .Fields("SHP").Value = i
                                 .Fields("part").Value = PartNumber
-                                For j = 0 To anumfields
+                                For j = 0 To aNumFields
                                     On Error Resume Next
 
                                     .Fields(j).Value = rsDBF.Fields(j).Value
@@ -414,7 +414,7 @@ SkipDBF:
                                 ' Errors while copying attribute values are ignored here. Handling
                                 ' goes back to ErrHandler before the coordinates are read.
                                 On Error Resume Next
-                                For j = 0 To anumfields
+                                For j = 0 To aNumFields
 
                                     .Fields(j).Value = rsDBF.Fields(j).Value
 

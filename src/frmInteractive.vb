@@ -81,39 +81,39 @@ Friend Class frmInteractive
             Case "moll", "mSanson"
 
                 HSPACE = 5
-                INCR = -OMEG
-                BB4 = cr
-                BB5 = ct
+                incr = -OMEG
+                bb4 = cr
+                bb5 = ct
 
 
                 For latline = -90 To 90 Step 30
 
-                    FIRST = 1
+                    first = 1
 
                     For longline = -180 To 180 Step HSPACE
 
-                        LONGDRAW = longline - OMEG
-                        If LONGDRAW > 180 Then LONGDRAW = -(360 - LONGDRAW)
-                        If LONGDRAW < -180 Then LONGDRAW = 360 + LONGDRAW
-                        LATDRAW = latline
-                        LONGDRAW = -LONGDRAW
-                        Y = 90 - LATDRAW
-                        X = 90 - LONGDRAW
+                        longdraw = longline - OMEG
+                        If longdraw > 180 Then longdraw = -(360 - longdraw)
+                        If longdraw < -180 Then longdraw = 360 + longdraw
+                        latdraw = latline
+                        longdraw = -longdraw
+                        Y = 90 - latdraw
+                        X = 90 - longdraw
                         py = Y
                         px = X
 
                         ' line5000 returns the horizontal offset in Y9 and the vertical one in X9.
                         ' convert2 turns them into picture coordinates.
-                        Call line5000(py, px, X9, Y9, x2, y22, LATDRAW, LONGDRAW)
+                        Call line5000(py, px, X9, Y9, x2, y22, latdraw, longdraw)
 
                         Call convert2(X9, Y9, a9, o9)
 
 
                         ' The first sample of each line flushes any points still pending, so each
                         ' grid line becomes its own polyline.
-                        If FIRST = 1 Then
+                        If first = 1 Then
                             If mdcount <> 0 Then Call add_object_net()
-                            FIRST = 0
+                            first = 0
                         Else
                             ' The equator is drawn with line width 1 and the other parallels with
                             ' 0.
@@ -136,29 +136,29 @@ Friend Class frmInteractive
                 Next
 
                 For longline = -180 To 180 Step 30
-                    FIRST = 1
+                    first = 1
 
                     For latline = -90 To 90 Step HSPACE
 
-                        LONGDRAW = longline - OMEG
+                        longdraw = longline - OMEG
 
-                        If LONGDRAW > 180 Then LONGDRAW = -(360 - LONGDRAW)
-                        If LONGDRAW < -180 Then LONGDRAW = 360 + LONGDRAW
-                        LATDRAW = latline
-                        If LATDRAW = 0 Then LATDRAW = 0.001
-                        LONGDRAW = -LONGDRAW
-                        Y = 90 - LATDRAW
-                        X = 90 - LONGDRAW
+                        If longdraw > 180 Then longdraw = -(360 - longdraw)
+                        If longdraw < -180 Then longdraw = 360 + longdraw
+                        latdraw = latline
+                        If latdraw = 0 Then latdraw = 0.001
+                        longdraw = -longdraw
+                        Y = 90 - latdraw
+                        X = 90 - longdraw
                         py = Y
                         px = X
 
-                        Call line5000(py, px, X9, Y9, x2, y22, LATDRAW, LONGDRAW)
+                        Call line5000(py, px, X9, Y9, x2, y22, latdraw, longdraw)
 
                         Call convert2(X9, Y9, a9, o9)
 
-                        If FIRST = 1 Then
+                        If first = 1 Then
                             If mdcount <> 0 Then Call add_object_net()
-                            FIRST = 0
+                            first = 0
 
                             pts(mdcount) = Int(CDbl(a9))
                             pts(mdcount + 1) = Int(CDbl(o9))
@@ -441,7 +441,7 @@ Friend Class frmInteractive
             'Check pole position was entered
             If PlateId(cd) <> Dip Then
                 ' Dip holds the plate id whose pole was looked up last, and a plate with the same
-                ' id reuses PLat, PLon and OMEG. Every matching row calls Rotate in turn. If no
+                ' id reuses PLat, PLon and Omeg. Every matching row calls Rotate in turn. If no
                 ' row matches, the values from the previous plate stay in force.
                 For loop3 = 1 To inc
 
@@ -449,9 +449,9 @@ Friend Class frmInteractive
 
                         PLat = rot(loop3, 1)
                         PLon = rot(loop3, 2)
-                        OMEG = rot(loop3, 3) * futureMult
+                        Omeg = rot(loop3, 3) * futureMult
 
-                        Call Rotate(PLat, PLon, OMEG)
+                        Call Rotate(PLat, PLon, Omeg)
 
                         Dip = PlateId(cd)
 
@@ -460,7 +460,7 @@ Friend Class frmInteractive
                 Next loop3
             Else
 
-                Call Rotate(PLat, PLon, OMEG)
+                Call Rotate(PLat, PLon, Omeg)
 
             End If
 
@@ -475,7 +475,7 @@ Friend Class frmInteractive
 
             ' locatefound holds pole latitude, longitude and angle to two decimals, separated by
             ' "/". Str adds a leading space to non-negative values, as in " 45.5/-120.25/ 12.3".
-            locatefound = Str(CDbl(VB6.Format(PLat, "0.00"))) & "/" & Str(CDbl(VB6.Format(PLon, "0.00"))) & "/" & Str(CDbl(VB6.Format(OMEG, "0.00")))
+            locatefound = Str(CDbl(VB6.Format(PLat, "0.00"))) & "/" & Str(CDbl(VB6.Format(PLon, "0.00"))) & "/" & Str(CDbl(VB6.Format(Omeg, "0.00")))
 
 
             For lines = 0 To lencon
