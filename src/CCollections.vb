@@ -442,12 +442,12 @@ Friend Class CPoint
         Dim tmppoint, StartPoint, EndPoint As CPoint
         Dim apoint As CPoint
         Dim apart As CPart
-        Dim partIndex, array_var(), I, K, counter As Integer
+        Dim partIndex, nearestVertex(), I, K, counter As Integer
         Dim found, hasNext As Boolean
         Dim dotproduct, mag, hyp, magx, magy, projx, projy As Double
 
         ' Indexed 1 to Count to match the 1-based parts; slot 0 is unused.
-        ReDim array_var(aPolyLine.Count)
+        ReDim nearestVertex(aPolyLine.Count)
 
         found = False
         partIndex = 0
@@ -461,21 +461,21 @@ Friend Class CPoint
                     If Not found Then
 
                         distance = Sqrt((Xcoord - apoint.X) ^ 2 + (Ycoord - apoint.Y) ^ 2)
-                        ' array_var(p) ends as the last vertex of part p that lowered the
+                        ' nearestVertex(p) ends as the last vertex of part p that lowered the
                         ' running minimum over all parts so far, or 1 when none did. The second
                         ' pass does not rest on it, since the nearest segment need not touch it.
-                        array_var(partIndex) = counter
+                        nearestVertex(partIndex) = counter
                         found = True
                     Else
                         hyp = Sqrt((Xcoord - apoint.X) ^ 2 + (Ycoord - apoint.Y) ^ 2)
-                        array_var(partIndex) = counter
+                        nearestVertex(partIndex) = counter
                         If hyp < distance Then distance = hyp
                     End If
                 Else
                     hyp = Sqrt((Xcoord - apoint.X) ^ 2 + (Ycoord - apoint.Y) ^ 2)
                     If hyp < distance Then
                         distance = hyp
-                        array_var(partIndex) = counter
+                        nearestVertex(partIndex) = counter
                     End If
                 End If
             Next apoint
@@ -551,14 +551,14 @@ Friend Class CPoint
     ''' is made, so a point inside still gets a positive distance.
     ''' </summary>
     Private Function DistanceToPolygon(ByRef aPolygon As CPolygon) As Double
-        Dim I, K, partIndex, array_var(), counter As Integer
+        Dim I, K, partIndex, nearestVertex(), counter As Integer
         Dim found As Boolean
         Dim distance, hyp, dotproduct, magx, magy, mag, projx, projy As Double
         Dim tmppoint, StartPoint, EndPoint As CPoint
         Dim apoint As CPoint
         Dim apart As CPart
 
-        ReDim array_var(aPolygon.Count)
+        ReDim nearestVertex(aPolygon.Count)
 
         found = False
         partIndex = 0
@@ -572,18 +572,18 @@ Friend Class CPoint
                     If Not found Then
 
                         distance = Sqrt((Xcoord - apoint.X) ^ 2 + (Ycoord - apoint.Y) ^ 2)
-                        array_var(partIndex) = counter
+                        nearestVertex(partIndex) = counter
                         found = True
                     Else
                         hyp = Sqrt((Xcoord - apoint.X) ^ 2 + (Ycoord - apoint.Y) ^ 2)
-                        array_var(partIndex) = counter
+                        nearestVertex(partIndex) = counter
                         If hyp < distance Then distance = hyp
                     End If
                 Else
                     hyp = Sqrt((Xcoord - apoint.X) ^ 2 + (Ycoord - apoint.Y) ^ 2)
                     If hyp < distance Then
                         distance = hyp
-                        array_var(partIndex) = counter
+                        nearestVertex(partIndex) = counter
                     End If
                 End If
             Next apoint

@@ -64,21 +64,21 @@ Module ExternalFiles
             If lef <> "" Then
 
 
-                Dim Lat As Single
-                Dim III As String
+                Dim lat As Single
+                Dim header As String
                 Dim long_ As Single
                 Dim pen As Single
                 Dim i As Short
 
                 FileOpen(1, filename, OpenMode.Input)
                 ' Two header fields are skipped.
-                Input(1, III)
-                Input(1, III)
+                Input(1, header)
+                Input(1, header)
                 i = 0
                 Do While Not EOF(1)
 
-                    Input(1, Lat)
                     Input(1, long_)
+                    Input(1, lat)
                     Input(1, pen)
                     ' Pen code 3 starts a new segment. The 1000 marker goes before the point, so
                     ' that record takes two slots.
@@ -86,11 +86,11 @@ Module ExternalFiles
                         longitude(i) = 1000
                         latitude(i) = 1000
                         i = i + 1
-                        longitude(i) = Lat
-                        latitude(i) = long_
+                        longitude(i) = long_
+                        latitude(i) = lat
                     Else
-                        longitude(i) = Lat
-                        latitude(i) = long_
+                        longitude(i) = long_
+                        latitude(i) = lat
                     End If
                     i = i + 1
                 Loop

@@ -3,7 +3,7 @@ Module RotationFinder
 
         Dim ramt, rphi, rthet As Double
         Dim i As Integer
-        Dim incl, sssrr, setphit, setthet, bamt, bphi, bthet As Double
+        Dim incl, setamt, setphit, setthet, bamt, bphi, bthet As Double
         Dim setmirr, mirr, sliding, ass, pos As Integer
         Dim a2, t2 As Double
         Dim t1, assoc As Integer
@@ -57,23 +57,23 @@ getout:         If t1 <> assoc Then _
             ' later record, 1 the earlier. Records at 10 and 20 with time 14 give
             ' (20-14)/(20-10) = 0.6.
             incl = (ttot - time) / (ttot - rottim)
-            sssrr = thot : setphit = p1 : setthet = t2
+            setamt = thot : setphit = p1 : setthet = t2
             bamt = p2 : bphi = dp1 : bthet = a2
 
 
             ' The later rotation reversed, combined with the earlier one, gives the turn
             ' between the two records.
-            adder(sssrr, setphit, -setthet, bamt, bphi, bthet, _
+            adder(setamt, setphit, -setthet, bamt, bphi, bthet, _
                   ramt, rphi, rthet)
 
 
             ' Scaling only the angle keeps that turn's pole, so the blend moves along one arc.
             rthet = rthet * incl
-            sssrr = thot : setphit = p1 : setthet = t2
+            setamt = thot : setphit = p1 : setthet = t2
             bamt = ramt : bphi = rphi : bthet = rthet
 
 
-            adder(sssrr, setphit, setthet, bamt, bphi, bthet, _
+            adder(setamt, setphit, setthet, bamt, bphi, bthet, _
                   ramt, rphi, rthet)
 
 
@@ -100,20 +100,20 @@ nextiter:   Loop
         ' column 4 set to 0, so a walk that reaches it stops there and uses its absolute
         ' rotation.
         For setmirr = 1 To inc
-            sssrr = rot(setmirr, 1) : setphit = rot(setmirr, 2)
+            setamt = rot(setmirr, 1) : setphit = rot(setmirr, 2)
             setthet = rot(setmirr, 3) : ass = Int(rot(setmirr, 4))
             If ass = 0 Then GoTo novar
             pos = rt(ass)
             bamt = rot(pos, 1) : bphi = rot(pos, 2) : bthet = rot(pos, 3)
-redo:           adder(sssrr, setphit, setthet, bamt, bphi, bthet, _
+redo:           adder(setamt, setphit, setthet, bamt, bphi, bthet, _
                   ramt, rphi, rthet)
             ass = Int(rot(pos, 4))
             If ass = 0 Then GoTo store
             pos = rt(ass)
-            sssrr = ramt : setphit = rphi : setthet = rthet
+            setamt = ramt : setphit = rphi : setthet = rthet
             bamt = rot(pos, 1) : bphi = rot(pos, 2) : bthet = rot(pos, 3)
             GoTo redo
-novar:          ramt = sssrr : rphi = setphit : rthet = setthet
+novar:          ramt = setamt : rphi = setphit : rthet = setthet
 store:          rot(setmirr, 1) = ramt : rot(setmirr, 2) = rphi
             rot(setmirr, 3) = rthet : rot(setmirr, 4) = 0
         Next

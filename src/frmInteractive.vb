@@ -70,9 +70,7 @@ Friend Class frmInteractive
         Dim longline As Integer
         Dim first As Object
         Dim bb4 As Object
-        Dim First2 As Object
-        Dim long1 As Object
-        Dim lat1 As Object
+        Dim linestep As Object
         Dim bb5 As Object
 
         Select Case cnet
@@ -187,10 +185,8 @@ Friend Class frmInteractive
 
                 VSPACE = 5
 
-                First2 = -180
-                long1 = +180
-                lat1 = 30
-                For lineofit = First2 To long1 Step lat1
+                linestep = 30
+                For lineofit = -180 To 180 Step linestep
                     ' BB is horizontal units per degree, 2π × circ × fc × cos 45° / 360, which is
                     ' about 1.234 at circ 100. The plate points halve and then double the same
                     ' term, so both scales match.
@@ -211,7 +207,7 @@ Friend Class frmInteractive
                     MDraw.LineColor = Color.Black
                 Next lineofit
 
-                For lineofit = -90 To 90 Step lat1
+                For lineofit = -90 To 90 Step linestep
 
                     ' The parallel ends are 180 × BB either side of cr, matching the outermost
                     ' meridians.
@@ -377,9 +373,8 @@ Friend Class frmInteractive
         On Error GoTo 0
         Dim RPITCH As Single
         Dim RDIP As Single
-        Dim RDIPX As Integer
-        Dim Dip As Short
-        Dim imp As String
+        Dim LastPlateId As Short
+        Dim farge As String
         Dim futureMult As Object
         Dim LongOffset As Object
         Dim cd As Integer
@@ -439,10 +434,10 @@ Friend Class frmInteractive
 
 
             'Check pole position was entered
-            If PlateId(cd) <> Dip Then
-                ' Dip holds the plate id whose pole was looked up last, and a plate with the same
-                ' id reuses PLat, PLon and Omeg. Every matching row calls Rotate in turn. If no
-                ' row matches, the values from the previous plate stay in force.
+            If PlateId(cd) <> LastPlateId Then
+                ' LastPlateId holds the plate id whose pole was looked up last, and a plate with
+                ' the same id reuses PLat, PLon and Omeg. Every matching row calls Rotate in turn.
+                ' If no row matches, the values from the previous plate stay in force.
                 For loop3 = 1 To inc
 
                     If rot(loop3, 5) = PlateId(cd) Then
@@ -453,7 +448,7 @@ Friend Class frmInteractive
 
                         Call Rotate(PLat, PLon, Omeg)
 
-                        Dip = PlateId(cd)
+                        LastPlateId = PlateId(cd)
 
                     End If
 
@@ -465,9 +460,7 @@ Friend Class frmInteractive
             End If
 
             ' The outline colour goes to add_object_int as an OLE colour number held in a string.
-            RDIPX = System.Drawing.ColorTranslator.ToOle(Color.Black) 'this statement now changes the color
-
-            imp = RDIPX
+            farge = System.Drawing.ColorTranslator.ToOle(Color.Black) 'this statement now changes the color
             PlateObject = PlateId(cd)
 
             FeaturePos = cd
@@ -555,7 +548,7 @@ Friend Class frmInteractive
                     Else
                         If md_count <> 0 Then
 
-                            Call add_object_int(imp)
+                            Call add_object_int(farge)
 
                         End If
 
@@ -565,7 +558,7 @@ Friend Class frmInteractive
 
                     If md_count <> 0 Then
 
-                        Call add_object_int(imp)
+                        Call add_object_int(farge)
 
                     End If
 
@@ -583,7 +576,7 @@ Friend Class frmInteractive
             Next lines
 
             ' Flushes the last polyline of this plate.
-            Call add_object_int(imp)
+            Call add_object_int(farge)
 
 
             'can ditch the lines joining plots, by putting this code here
@@ -603,7 +596,7 @@ dontdraw2:
     ''' galls(). O and A are ByRef and come back wrapped, sign-flipped and with latitude 0 moved to
     ''' 0.001, so draw_bugs passes copies.
     ''' </summary>
-    Public Sub test(ByRef O As Object, ByRef A As Object, ByRef x1 As Object, ByRef y1 As Object)
+    Public Sub project_point(ByRef O As Object, ByRef A As Object, ByRef x1 As Object, ByRef y1 As Object)
 
         Dim LongOffset As Object
         Dim X As Object
@@ -724,8 +717,7 @@ dontdraw2:
 	Sub mnuClip_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuClip.Click
 		
 		Dim ob As Integer
-        ob = 0
-        ob = ob + 16
+        ob = 16
 
         Dim clipData As Object
         Dim ret As Short
@@ -762,7 +754,7 @@ dontdraw2:
             bugslatd = bugslat(ww)
             bugslongd = bugslong(ww)
 
-            Call test(bugslongd, bugslatd, x9, y9)
+            Call project_point(bugslongd, bugslatd, x9, y9)
             bb3 = 40
             MDraw.TextColor = Color.Red
             MDraw.LineColor = Color.Black
@@ -777,8 +769,8 @@ dontdraw2:
     End Sub
 	
 	''' <summary>
-	''' Names starting with "m" ("moll", "mSanson") pass through unrotated. test() also scales the
-	''' pan offsets by fc, and the two agree while fc is 1, as Load sets it.
+	''' Names starting with "m" ("moll", "mSanson") pass through unrotated. project_point() also
+	''' scales the pan offsets by fc, and the two agree while fc is 1, as Load sets it.
 	''' </summary>
 	Public Sub convert2(ByRef X As Object, ByRef Y As Object, ByRef x1 As Object, ByRef y1 As Object)
 		
@@ -844,7 +836,7 @@ dontdraw2:
     ''' point is dropped, and the counter is reset either way.
     ''' </summary>
     Public Sub add_object_net()
-        Dim imp As Object
+        Dim farge As Object
         If mdcount = 0 Then
 
             Exit Sub
@@ -857,7 +849,7 @@ dontdraw2:
                 MDraw.SetParams(0, mdcount / 2, pts, 0)
 
                 MDraw.LineWidth = lineW
-                MDraw.LineColor = System.Drawing.ColorTranslator.FromOle(imp)
+                MDraw.LineColor = System.Drawing.ColorTranslator.FromOle(farge)
 
             End If
 
