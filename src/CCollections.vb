@@ -442,17 +442,12 @@ Friend Class CPoint
         Dim tmppoint, StartPoint, EndPoint As CPoint
         Dim apoint As CPoint
         Dim apart As CPart
-        Dim partIndex, nearestVertex(), I, K, counter As Integer
+        Dim I, K, counter As Integer
         Dim found, hasNext As Boolean
         Dim dotproduct, mag, hyp, magx, magy, projx, projy As Double
 
-        ' Indexed 1 to Count to match the 1-based parts; slot 0 is unused.
-        ReDim nearestVertex(aPolyLine.Count)
-
         found = False
-        partIndex = 0
         For Each apart In aPolyLine
-            partIndex = partIndex + 1
             counter = 0
             For Each apoint In apart
                 counter = counter + 1
@@ -461,22 +456,14 @@ Friend Class CPoint
                     If Not found Then
 
                         distance = Sqrt((Xcoord - apoint.X) ^ 2 + (Ycoord - apoint.Y) ^ 2)
-                        ' nearestVertex(p) ends as the last vertex of part p that lowered the
-                        ' running minimum over all parts so far, or 1 when none did. The second
-                        ' pass does not rest on it, since the nearest segment need not touch it.
-                        nearestVertex(partIndex) = counter
                         found = True
                     Else
                         hyp = Sqrt((Xcoord - apoint.X) ^ 2 + (Ycoord - apoint.Y) ^ 2)
-                        nearestVertex(partIndex) = counter
                         If hyp < distance Then distance = hyp
                     End If
                 Else
                     hyp = Sqrt((Xcoord - apoint.X) ^ 2 + (Ycoord - apoint.Y) ^ 2)
-                    If hyp < distance Then
-                        distance = hyp
-                        nearestVertex(partIndex) = counter
-                    End If
+                    If hyp < distance Then distance = hyp
                 End If
             Next apoint
         Next apart
@@ -551,19 +538,15 @@ Friend Class CPoint
     ''' is made, so a point inside still gets a positive distance.
     ''' </summary>
     Private Function DistanceToPolygon(ByRef aPolygon As CPolygon) As Double
-        Dim I, K, partIndex, nearestVertex(), counter As Integer
+        Dim I, K, counter As Integer
         Dim found As Boolean
         Dim distance, hyp, dotproduct, magx, magy, mag, projx, projy As Double
         Dim tmppoint, StartPoint, EndPoint As CPoint
         Dim apoint As CPoint
         Dim apart As CPart
 
-        ReDim nearestVertex(aPolygon.Count)
-
         found = False
-        partIndex = 0
         For Each apart In aPolygon
-            partIndex = partIndex + 1
             counter = 0
             For Each apoint In apart
                 counter = counter + 1
@@ -572,19 +555,14 @@ Friend Class CPoint
                     If Not found Then
 
                         distance = Sqrt((Xcoord - apoint.X) ^ 2 + (Ycoord - apoint.Y) ^ 2)
-                        nearestVertex(partIndex) = counter
                         found = True
                     Else
                         hyp = Sqrt((Xcoord - apoint.X) ^ 2 + (Ycoord - apoint.Y) ^ 2)
-                        nearestVertex(partIndex) = counter
                         If hyp < distance Then distance = hyp
                     End If
                 Else
                     hyp = Sqrt((Xcoord - apoint.X) ^ 2 + (Ycoord - apoint.Y) ^ 2)
-                    If hyp < distance Then
-                        distance = hyp
-                        nearestVertex(partIndex) = counter
-                    End If
+                    If hyp < distance Then distance = hyp
                 End If
             Next apoint
         Next apart
