@@ -75,8 +75,9 @@ Module ESRI
         ' the filetype can not be set only read using enumeration cshapefile.shapefiletype.typeType
         ' this is type typpedef found within the ccshape.dll see pragma section header files (mshape.tlb)
 
-        ' Point and multipoint files write no entries, so they end with lencon -1.
-        lencon = 0
+        ' lencon counts the entries written so far and is the next free index. Point and
+        ' multipoint files write no entries, so they end with lencon -1.
+        lencon = 0 'total number of points read from file (continuos)
         Select Case Shp.FileType
 
             Case CShapeFile.SHAPEFILETYPE.typePoint
@@ -117,8 +118,6 @@ Module ESRI
 
             Case CShapeFile.SHAPEFILETYPE.typePolyLine
 
-                ' lencon counts the entries written so far and is the next free index.
-                lencon = 0 'total number of points read from file (continuos)
                 For lFieldIndex = 1 To lTest
                     oPolyline = Shp.Item(lFieldIndex)
                     oShape = oPolyline
@@ -140,7 +139,6 @@ Module ESRI
                     End If
                 Next
             Case CShapeFile.SHAPEFILETYPE.typePolygon
-                lencon = 0
                 For lFieldIndex = 1 To lTest
                     oPolygon = Shp.Item(lFieldIndex)
                     oShape = oPolygon
